@@ -1,0 +1,13 @@
+Public Class ZipJ
+    <System.Runtime.InteropServices.DllImport("ZIP32J.DLL", CharSet:=System.Runtime.InteropServices.CharSet.Ansi)> _
+    Public Shared Function ZipGetVersion() As Short
+    End Function
+
+    ''' <summary>
+    ''' The ZIP archive is created by running the command text in szCmdLine, and dwSize is the size
+    ''' passed for szOutput.
+    ''' </summary>
+    <System.Runtime.InteropServices.DllImport("ZIP32J.DLL", CharSet:=System.Runtime.InteropServices.CharSet.Ansi)> _
+    Public Shared Function Zip(ByVal hwnd As IntPtr, ByVal szCmdLine As String, ByVal szOutput As String, ByVal dwSize As Integer) As Integer
+    End Function
+End Class
