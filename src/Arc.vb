@@ -521,13 +521,13 @@ ByVal lpdwWriteSize As UInt32 _
         ' no Case matches and 0 is returned.
         Select Case ArcMode
             Case eArcMode.Lha
-                Return Unlha.f(hwnd, szCmdLine, szOutput, dwSize)
+                Return Unlha.Unlha(hwnd, szCmdLine, szOutput, dwSize)
             Case eArcMode.Zip
                 Return Unzip.UnZip(hwnd, szCmdLine, szOutput, dwSize)
             Case eArcMode.SevenZip
-                Return SevenZip.d(hwnd, szCmdLine, szOutput, dwSize)
+                Return SevenZip.SevenZip_Renamed(hwnd, szCmdLine, szOutput, dwSize)
             Case eArcMode.Rar
-                Return Unrar.a(hwnd, szCmdLine, szOutput, dwSize)
+                Return Unrar.Unrar_Renamed(hwnd, szCmdLine, szOutput, dwSize)
         End Select
     End Function
 #End Region
@@ -548,13 +548,13 @@ ByVal lpdwWriteSize As UInt32 _
         ' are identical to Melt, so the command string alone decides what those libraries do.
         Select Case ArcMode
             Case eArcMode.Lha
-                Return Unlha.f(hwnd, szCmdLine, szOutput, dwSize)
+                Return Unlha.Unlha(hwnd, szCmdLine, szOutput, dwSize)
             Case eArcMode.Zip
                 Return ZipJ.Zip(hwnd, szCmdLine, szOutput, dwSize)
             Case eArcMode.SevenZip
-                Return SevenZip.d(hwnd, szCmdLine, szOutput, dwSize)
+                Return SevenZip.SevenZip_Renamed(hwnd, szCmdLine, szOutput, dwSize)
             Case eArcMode.Rar
-                Return Unrar.a(hwnd, szCmdLine, szOutput, dwSize)
+                Return Unrar.Unrar_Renamed(hwnd, szCmdLine, szOutput, dwSize)
         End Select
     End Function
 
@@ -573,14 +573,14 @@ ByVal lpdwWriteSize As UInt32 _
         ' szOutput and dwSize are not passed in that case. The other formats match Compress.
         Select Case ArcMode
             Case eArcMode.Lha
-                Return Unlha.f(hwnd, szCmdLine, szOutput, dwSize)
+                Return Unlha.Unlha(hwnd, szCmdLine, szOutput, dwSize)
             Case eArcMode.Zip
                 Dim arg As String = szCmdLine
                 Return ZipE.ZpArchive(hwnd, arg, Nothing)
             Case eArcMode.SevenZip
-                Return SevenZip.d(hwnd, szCmdLine, szOutput, dwSize)
+                Return SevenZip.SevenZip_Renamed(hwnd, szCmdLine, szOutput, dwSize)
             Case eArcMode.Rar
-                Return Unrar.a(hwnd, szCmdLine, szOutput, dwSize)
+                Return Unrar.Unrar_Renamed(hwnd, szCmdLine, szOutput, dwSize)
         End Select
     End Function
 

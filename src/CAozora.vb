@@ -1578,17 +1578,16 @@ Public Class CAozora
                     Return True
                 End If
                 Return False
-            ' For an archive, only the first text entry reported by GetAozoraArcList is read,
+            ' For an archive, only the first text entry reported by GetArcAozoraFile is read,
             ' through the archive path of ReadText.
             Case frmMain.eFileMode.Lha, frmMain.eFileMode.Zip, frmMain.eFileMode.Rar
-                Dim lstFiles As New ArrayList
                 Dim ArcMode As Arc.eArcMode = Me.FileMode
-                CAozoraSerch.GetAozoraArcList(rOwner, lstFiles, file, ArcMode)
+                Dim lstFiles As ArrayList = rOwner.GetArcAozoraFile(ArcMode, file)
                 If lstFiles.Count = 0 Then Me.ErrMsg = "圧縮ファイル中にテキストが見つかりませんでした。" : Return False
-                Dim FileName As String = lstFiles(0).ArcFile
-                Dim Len As UInteger = lstFiles(0).ArcLen
+                Dim FileName As String = lstFiles(0).szFileName
+                Dim Len As UInteger = lstFiles(0).dwOriginalSize
                 lstFiles.Clear()
-                Return Me.ReadText(rOwner, Nothing, frmMain.eFileMode.Zip, file, FileName, Len, rProgressBar, False, Me.log)
+                Return Me.ReadText(rOwner, Nothing, Me.FileMode, file, FileName, Len, rProgressBar, False, Me.log)
             Case frmMain.eFileMode.Text
                 Me.ErrMsg = "対応していないデータ形式です。"
                 Return False

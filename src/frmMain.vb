@@ -1669,7 +1669,7 @@ ByVal FontFace As String, ByVal FontSize As String) As String
         Environment.CurrentDirectory = src
         Dim strArg As String = "metadata.opf -c1 -unicode"
         Dim MobiGen As New System.Diagnostics.ProcessStartInfo
-        MobiGen.FileName = YenMark(GetAppPath()) & MOBIGEN
+        MobiGen.FileName = YenMark(GetAppPath()) & frmMain.MOBIGEN
         MobiGen.Arguments = strArg
         MobiGen.WindowStyle = ProcessWindowStyle.Minimized
         If bBatch Then
