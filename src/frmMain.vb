@@ -140,6 +140,7 @@ Partial Public Class frmMain
         AozoraCard.ProxyPort = Ini.ProxyPort
         AozoraCard.ProxyID = Ini.ProxyId
         AozoraCard.ProxyPW = Ini.ProxyPw
+        AozoraCard.YahooAPI = Ini.YahooApiUrl
         ' These four settings are overwritten on every start, so the values saved in the ini for
         ' them never reach this session's reads.
         Ini.bRssFigure = True
@@ -1782,6 +1783,7 @@ ByVal FontFace As String, ByVal FontSize As String) As String
             AozoraCard.ProxyPort = Ini.ProxyPort
             AozoraCard.ProxyID = Ini.ProxyId
             AozoraCard.ProxyPW = Ini.ProxyPw
+            AozoraCard.YahooAPI = Ini.YahooApiUrl
         End If
         dlg.Dispose()
     End Sub

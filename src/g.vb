@@ -35,6 +35,7 @@ Public Module g
             frm.AozoraCard.ProxyPort = Ini.ProxyPort
             frm.AozoraCard.ProxyID = Ini.ProxyId
             frm.AozoraCard.ProxyPW = Ini.ProxyPw
+            frm.AozoraCard.YahooAPI = Ini.YahooApiUrl
             If frm.SetInputFile(args(0), frm.txtText) Then
                 frm.ViewTitleAndAuthor(True)
                 Dim title As String = frm.txtTitle.Text
