@@ -281,8 +281,8 @@ Public Class CAozora
         ''' <summary>
         ''' With no parentheses at all, the name is the second space-separated word, or the whole
         ''' text if there is no space. Otherwise the text inside the first full-width pair is used,
-        ''' or inside the first ASCII pair when no full-width "（" exists. For example,
-        ''' "挿絵（fig01.png）入る" gives fig01.png.
+        ''' or inside the first ASCII pair when no full-width "（" exists, up to the first 、. For
+        ''' example, "挿絵（fig01.png、横321×縦123）入る" gives fig01.png.
         ''' </summary>
         Private Function GetFilename(ByVal txt As String) As String
             If InStr(txt, "（") = 0 And InStr(txt, "(") = 0 Then
@@ -313,6 +313,7 @@ Public Class CAozora
                     End If
                 Next
             End If
+            strRet = strRet.Split("、"c)(0)
             ' Empty parentheses fall back to the whole annotation text.
             If strRet.Length = 0 Then Return txt
             If Mid(strRet, 1, 1) = """" Then strRet = Mid(strRet, 2)
@@ -1169,7 +1170,7 @@ Public Class CAozora
                 bBold = False
             End If
             ' Recursive calls for children pass False, so child text stays on the parent's line.
-            If bCrlf Then ret.AppendLine("")
+            If bCrlf Then ret.Append(vbCrLf)
         End Sub
     End Class
 

@@ -453,7 +453,7 @@ Public Class CImageConv
             For i = 0 To iTempImage.Width - 1
                 BitmapNo = Stride * j + i * BitmapStride
                 If GrayMode = 3 Then
-                    iGray = RGB2Gray(SrcBuff(BitmapNo), SrcBuff(BitmapNo + 1), SrcBuff(BitmapNo + 2))
+                    iGray = RGB2Gray(SrcBuff(BitmapNo + 2), SrcBuff(BitmapNo + 1), SrcBuff(BitmapNo))
                 Else
                     iGray = SrcBuff(BitmapNo + GrayMode)
                 End If

@@ -1495,7 +1495,7 @@ ByVal FontFace As String, ByVal FontSize As String) As String
                     ' An illustration without an embedded image is searched for in the input
                     ' archive by file name only, ignoring folders and case, and then loaded with
                     ' GetFigure. For plain-text input the archive search is skipped and GetFigure
-                    ' gets an empty entry name.
+                    ' gets the picture's own name, taken from the folder of the text.
                     If hLine.Figure Is Nothing Then
                         If m_FileMode <> eFileMode.Text Then
                             Dim obj As Object = GetArchiveList(Aozora.FileMode, 0, m_InputFile)
@@ -1511,6 +1511,8 @@ ByVal FontFace As String, ByVal FontSize As String) As String
                                     End If
                                 Next
                             End If
+                        Else
+                            arcFile = File
                         End If
                         fig = CAozora.GetFigure(Me, Aozora.FileMode, m_InputFile, arcFile, arcSize, Ini.bZipKakko)
                     Else
@@ -1580,8 +1582,8 @@ ByVal FontFace As String, ByVal FontSize As String) As String
                     bFirst = True
                 End If
             Next
-            ' The last two characters of GetLine are dropped, so a 6-character result keeps its
-            ' first 4. Results shorter than 2 characters are kept whole.
+            ' The CR LF that ends GetLine is dropped. A line that renders to nothing has no CR LF
+            ' and is kept whole.
             Dim buf As String = Line.GetLine
             If buf.Length >= 2 Then
                 buf = buf.Substring(0, buf.Length - 2)
