@@ -39,7 +39,8 @@ typedef struct {
 #define MAXARC 64
 static ARC arcs[MAXARC];
 
-/* Reader for one format; zip, lha and rar names without a UTF-8 flag are Windows code page 932 */
+/* Reader for one format; zip, lha and rar names without a UTF-8 mark are read as Windows code
+   page 932, as the Japanese Windows libraries read them */
 static struct archive *reader(int fmt, const char *file)
 {
     struct archive *a = archive_read_new();
@@ -57,10 +58,18 @@ static struct archive *reader(int fmt, const char *file)
     return a;
 }
 
+/* The entry's name in UTF-8 ("" when it cannot be converted) */
 static const char *entry_name(struct archive_entry *e)
 {
     const char *n = archive_entry_pathname_utf8(e);
-    return n ? n : archive_entry_pathname(e);
+    if (!n) n = archive_entry_pathname(e);
+    return n ? n : "";
+}
+
+static int next(struct archive *a, struct archive_entry **e)
+{
+    int rc = archive_read_next_header(a, e);
+    return rc == ARCHIVE_OK || rc == ARCHIVE_WARN;
 }
 
 static void slashes(char *s)
@@ -206,7 +215,7 @@ static int extract_mem(int fmt, const char *cmd, unsigned char *buf, uint32_t si
     struct archive *a = k == 2 ? reader(fmt, args[0]) : NULL;
     struct archive_entry *e;
     if (a) {
-        while (archive_read_next_header(a, &e) >= ARCHIVE_WARN) {
+        while (next(a, &e)) {
             if (!match(fmt, args[1], entry_name(e))) continue;
             la_ssize_t got = 0, r = 0;
             while (got < size && (r = archive_read_data(a, buf + got, size - got)) > 0) got += r;
@@ -245,7 +254,7 @@ static int melt(int fmt, const char *cmd)
     struct archive *a = k > 0 ? reader(fmt, args[0]) : NULL;
     struct archive_entry *e;
     if (a) {
-        while (archive_read_next_header(a, &e) >= ARCHIVE_WARN) {
+        while (next(a, &e)) {
             const char *name = entry_name(e);
             int m = 0;
             for (i = first; i < k; i++) m |= match(fmt, args[i], name);
