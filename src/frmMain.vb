@@ -171,11 +171,13 @@ Partial Public Class frmMain
 
     ''' <summary>
     ''' Play starts the sound asynchronously and returns. A missing or unreadable file is ignored,
-    ''' so finishing a conversion can never fail here.
+    ''' so finishing a conversion can never fail here. Load reads the file first on this thread, so
+    ''' under Mono a missing file is caught here rather than raised on Play's worker thread.
     ''' </summary>
     Public Sub PlayWave()
         Try
             Dim sp As New System.Media.SoundPlayer(waveFile)
+            sp.Load()
             sp.Play()
         Catch ex As Exception
             'エラーが発生した時には、何もしない
