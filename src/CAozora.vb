@@ -1169,7 +1169,7 @@ Public Class CAozora
                 bBold = False
             End If
             ' Recursive calls for children pass False, so child text stays on the parent's line.
-            If bCrlf Then ret.AppendLine("")
+            If bCrlf Then ret.Append(vbCrLf)
         End Sub
     End Class
 
