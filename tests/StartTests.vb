@@ -41,6 +41,25 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub SettingsDialogShowsAndSavesOnOK()
+        Dim f As frmMain = NewMain()
+        g.Ini.Parse = 1 : g.Ini.FileLimit = 40000 : g.Ini.AuthorPrio = 2
+        Dim dlg As New frmSetting
+        AddHandler dlg.Shown, Sub()
+                                  Assert.Equal("40000", dlg.txtFileLimit.Text)
+                                  Assert.Equal(1, dlg.cmbParse.SelectedIndex)
+                                  Assert.True(dlg.radAuthorName.Checked)
+                                  dlg.txtFileLimit.Text = "777"
+                                  dlg.radRubyText.Checked = True
+                                  dlg.DialogResult = System.Windows.Forms.DialogResult.OK
+                              End Sub
+        Assert.True(dlg.ShowDlg(f))
+        Assert.Equal(777, g.Ini.FileLimit)
+        Assert.Equal(1, g.Ini.RubyMode)
+        Assert.Equal(2, g.Ini.AuthorPrio)
+    End Sub
+
+    <Fact>
     Public Sub ClosingSavesSettingsAndNextStartReadsThem()
         Dim ini As String = Path.Combine(g.GetAppPath(), "default.ini")
         Try
