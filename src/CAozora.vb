@@ -323,15 +323,17 @@ Public Class CAozora
 
         ''' <summary>
         ''' Finds where the reading's base text starts. An explicit "｜" marker sibling wins.
-        ''' Otherwise the base is the run of same-class characters ending just before this node. In
-        ''' both cases the base ends at the parent cell Pos-1.
+        ''' Otherwise the base is the run of same-class characters ending just before this node and
+        ''' starting no earlier than the previous reading. In both cases the base ends at the parent cell Pos-1.
         ''' </summary>
         Public Sub SetRubi()
             Dim iStart As Integer = Pos - 1
             If iStart < 0 Then Exit Sub
             Dim dotRoot As cALine = Nothing
+            Dim iMin As Integer = 0
             ' Siblings are scanned in Pos order, and the scan stops at this node. An earlier 《…》
-            ' sibling clears any bar seen before it, so each "｜" serves only the next reading. For
+            ' sibling clears any bar seen before it, so each "｜" serves only the next reading, and
+            ' it sets iMin, so the automatic base cannot reach back over that reading either. For
             ' example, in "｜東京《とうきょう》", the bar has Pos 0 and the reading has Pos 2.
             For Each a As cALine In Me.Parent.Children
                 If a.Pos > Me.Pos Then Exit For
@@ -343,6 +345,7 @@ Public Class CAozora
                             Exit For
                         Else
                             dotRoot = Nothing
+                            iMin = a.Pos
                         End If
                     End If
                 End If
@@ -350,10 +353,10 @@ Public Class CAozora
             Dim i As Integer = iStart
             ' Automatic base. In "私は漢字《かんじ》", iStart is 3 (字, Kanji). The previous cell 漢 is also
             ' Kanji, so i becomes 2. は is Kana, so the scan stops. The base is 漢字. None-class
-            ' cells such as "ー" never stop the scan.
+            ' cells such as "ー" never stop the scan. The scan ends at iMin at the latest.
             If dotRoot Is Nothing Then
                 Dim m As cAChar.eCharMode = CType(Me.Parent.AChars(i), cAChar).IsCharMode()
-                Do While i <> 0
+                Do While i > iMin
                     Dim m2 As cAChar.eCharMode = CType(Me.Parent.AChars(i - 1), cAChar).IsCharMode()
                     If m2 = cAChar.eCharMode.None Or m = m2 Then
                         'OK
@@ -396,8 +399,10 @@ Public Class CAozora
         ''' One-shot commands that affect only the line holding the annotation. They write to
         ''' Parent, overwriting the values Parent copied from Root a moment earlier, and leave Root
         ''' alone. A page break is set on this node, and the parent's CalcTag loop carries it up.
+        ''' Block forms ("ここから…") are left to SetStart.
         ''' </summary>
         Public Function SetNow(ByRef vals() As String) As Boolean
+            If vals(0).Contains("ここから") Then Return False
             If vals(0).Contains("改ページ") Or vals(0).Contains("改頁") Or vals(0).Contains("改丁") Or vals(0).Contains("改段") Then
                 Me.bPageBreak = True
                 Me.Enabled = False
@@ -1052,8 +1057,8 @@ Public Class CAozora
                     ret.Append("</span>")
                     textSizeTag = 0
                 End If
-                ' For a reading, the loop advances i through the base cells, so c ends on the cell
-                ' after the base. The shared code below then appends that cell.
+                ' For a reading, the loop advances i through the base cells and then steps back to
+                ' the last base cell, so the next cell is written by the next pass as its own cell.
                 If c.BaseCount > 0 Then
                     Dim rubi As String = c.Rubi
                     ' RubyMode 0 writes ruby markup. The rp parentheses are shown by readers
@@ -1115,18 +1120,19 @@ Public Class CAozora
                             End If
                         End If
                     End If
-                End If
-                ' Appends the current cell. After a reading this is the cell that follows the
-                ' base.
-                ret.Append(c.s)
+                    i -= 1
+                Else
+                    ' Appends the current cell.
+                    ret.Append(c.s)
 
-                ' An unresolved gaiji keeps its description in parentheses after it. For example,
-                ' a cell "※" with Gaiji "X" is written as "※(X)".
-                If c.Gaiji <> "" Then
-                    If Me.Root.bRubyHan Then
-                        ret.Append("(" & c.Gaiji & ")")
-                    Else
-                        ret.Append("（" & c.Gaiji & "）")
+                    ' An unresolved gaiji keeps its description in parentheses after it. For
+                    ' example, a cell "※" with Gaiji "X" is written as "※(X)".
+                    If c.Gaiji <> "" Then
+                        If Me.Root.bRubyHan Then
+                            ret.Append("(" & c.Gaiji & ")")
+                        Else
+                            ret.Append("（" & c.Gaiji & "）")
+                        End If
                     End If
                 End If
 
