@@ -401,7 +401,7 @@ Public Class CMeCab
     ''' throws.
     ''' </summary>
     Public Declare Ansi Function mecab_new2 Lib "C:\Program Files\MeCab\bin\libmecab.dll" (ByVal arg As String) As IntPtr
-    Public Declare Ansi Function mecab_sparse_tostr Lib "C:\Program Files\MeCab\bin\libmecab.dll" (ByVal m As IntPtr, ByVal str As String) As IntPtr
+    Public Declare Ansi Function mecab_sparse_tostr Lib "C:\Program Files\MeCab\bin\libmecab.dll" (ByVal m As IntPtr, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal str As String) As IntPtr
     ''' <summary>
     ''' Frees the tagger made by mecab_new2. It must be called once per handle after the last parse.
     ''' </summary>
