@@ -784,9 +784,8 @@ Partial Public Class frmMain
             TitleAndAuthor.AuthorYomi = AozoraCard.AuthorReading
             TitleAndAuthor.AuthorRoma = AozoraCard.AuthorRoma
         Else
-            ' This branch is keyed on TitlePrio 2, the same test as for the title. AuthorPrio only
-            ' affects the card test above it.
-            If Not bXmlOrHtml And Not Ini.bAozoraTag Or (Not bXmlOrHtml And Ini.bAozoraTag And (Ini.TitlePrio = 2)) Then
+            ' The file-name route, chosen like the title's but with AuthorPrio 2.
+            If Not bXmlOrHtml And Not Ini.bAozoraTag Or (Not bXmlOrHtml And Ini.bAozoraTag And (Ini.AuthorPrio = 2)) Then
                 'XML・HTMLでない場合
                 '(初期設定と書いてあるけど、青空設定がOFFの場合)
                 '(初期設定と書いてあり、青空設定がONの場合)
@@ -853,7 +852,7 @@ Partial Public Class frmMain
                 If AozoraCard.Kana.Contains("旧") Then
                     TitleAndAuthor.Title &= " (旧字)"
                     TitleAndAuthor.TitleYomi &= " (きゅうじ)"
-                    TitleAndAuthor.TitleRoma &= " (kyuuj)"
+                    TitleAndAuthor.TitleRoma &= " (kyuuji)"
                 End If
             End If
         End If
