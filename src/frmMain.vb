@@ -172,11 +172,13 @@ Partial Public Class frmMain
 
     ''' <summary>
     ''' Play starts the sound asynchronously and returns. A missing or unreadable file is ignored,
-    ''' so finishing a conversion can never fail here.
+    ''' so finishing a conversion can never fail here. Load reads the file first on this thread, so
+    ''' under Mono a missing file is caught here rather than raised on Play's worker thread.
     ''' </summary>
     Public Sub PlayWave()
         Try
             Dim sp As New System.Media.SoundPlayer(waveFile)
+            sp.Load()
             sp.Play()
         Catch ex As Exception
             'エラーが発生した時には、何もしない
@@ -785,9 +787,8 @@ Partial Public Class frmMain
             TitleAndAuthor.AuthorYomi = AozoraCard.AuthorReading
             TitleAndAuthor.AuthorRoma = AozoraCard.AuthorRoma
         Else
-            ' This branch is keyed on TitlePrio 2, the same test as for the title. AuthorPrio only
-            ' affects the card test above it.
-            If Not bXmlOrHtml And Not Ini.bAozoraTag Or (Not bXmlOrHtml And Ini.bAozoraTag And (Ini.TitlePrio = 2)) Then
+            ' The file-name route, chosen like the title's but with AuthorPrio 2.
+            If Not bXmlOrHtml And Not Ini.bAozoraTag Or (Not bXmlOrHtml And Ini.bAozoraTag And (Ini.AuthorPrio = 2)) Then
                 'XML・HTMLでない場合
                 '(初期設定と書いてあるけど、青空設定がOFFの場合)
                 '(初期設定と書いてあり、青空設定がONの場合)
@@ -854,7 +855,7 @@ Partial Public Class frmMain
                 If AozoraCard.Kana.Contains("旧") Then
                     TitleAndAuthor.Title &= " (旧字)"
                     TitleAndAuthor.TitleYomi &= " (きゅうじ)"
-                    TitleAndAuthor.TitleRoma &= " (kyuuj)"
+                    TitleAndAuthor.TitleRoma &= " (kyuuji)"
                 End If
             End If
         End If
@@ -1496,7 +1497,7 @@ ByVal FontFace As String, ByVal FontSize As String) As String
                     ' An illustration without an embedded image is searched for in the input
                     ' archive by file name only, ignoring folders and case, and then loaded with
                     ' GetFigure. For plain-text input the archive search is skipped and GetFigure
-                    ' gets an empty entry name.
+                    ' gets the picture's own name, taken from the folder of the text.
                     If hLine.Figure Is Nothing Then
                         If m_FileMode <> eFileMode.Text Then
                             Dim obj As Object = GetArchiveList(Aozora.FileMode, 0, m_InputFile)
@@ -1512,6 +1513,8 @@ ByVal FontFace As String, ByVal FontSize As String) As String
                                     End If
                                 Next
                             End If
+                        Else
+                            arcFile = File
                         End If
                         fig = CAozora.GetFigure(Me, Aozora.FileMode, m_InputFile, arcFile, arcSize, Ini.bZipKakko)
                     Else
@@ -1581,8 +1584,8 @@ ByVal FontFace As String, ByVal FontSize As String) As String
                     bFirst = True
                 End If
             Next
-            ' The last two characters of GetLine are dropped, so a 6-character result keeps its
-            ' first 4. Results shorter than 2 characters are kept whole.
+            ' The CR LF that ends GetLine is dropped. A line that renders to nothing has no CR LF
+            ' and is kept whole.
             Dim buf As String = Line.GetLine
             If buf.Length >= 2 Then
                 buf = buf.Substring(0, buf.Length - 2)
