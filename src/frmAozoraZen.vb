@@ -217,12 +217,11 @@ Public Class frmAozoraZen
                         End If
                         ' Tries "[A] T.ePub", then "(2)" up to "(9)"; if "[A] T.ePub" and "[A] T
                         ' (2).ePub" exist, i ends at 3. If all nine exist, i reaches 10 and the
-                        ' entry is skipped. The name always ends in .ePub, even when Mobi output
-                        ' is chosen.
+                        ' entry is skipped. With Mobi output the name ends in .mobi instead.
                         Do
                             outEPubFileName = "[" & Author & "] " & Title
                             If i > 1 Then outEPubFileName &= " (" & CStr(i) & ")"
-                            outEPubFileName &= ".ePub"
+                            outEPubFileName &= IIf(g.Ini.bMobi, ".mobi", ".ePub")
                             If System.IO.File.Exists(g.YenMark(outEPubFilePath) & outEPubFileName) = False Then Exit Do
                             i += 1
                         Loop While (i <= 9)

@@ -149,8 +149,8 @@ Public Class ArcTests
         Assert.Contains("<p>　名前はまだ無い。</p>", page)
     End Sub
 
-    <Fact>
-    Public Sub AozoraZenConvertsEveryRubyZipIntoItsAuthorFolder()
+    ''' <summary>入力フォルダ(サブフォルダに_rubyのzip、直下にもう一つのzip)を青空・全で変換し、出力フォルダを返す</summary>
+    Private Function RunAozoraZen(ByVal bMobi As Boolean) As String
         Dim dir As String = NewDir(), inDir As String = Path.Combine(dir, "in"), outDir As String = Path.Combine(dir, "out")
         Directory.CreateDirectory(Path.Combine(inDir, "sub"))
         Directory.CreateDirectory(outDir)
@@ -159,17 +159,31 @@ Public Class ArcTests
         MakeArc(inDir, "neko_2.zip", "neko.txt")
         Dim f As frmMain = NewMain()
         g.Ini.OutputZenPath = outDir
+        g.Ini.bMobi = bMobi
         Dim z As New frmAozoraZen
         GetType(frmAozoraZen).GetField("mOwner", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(z, f)
         Using log As New StreamWriter(Path.Combine(outDir, "log.txt"), False, SJis)
             z.ExecAozoraZen(log, inDir, True)
         End Using
+        Return outDir
+    End Function
+
+    <Fact>
+    Public Sub AozoraZenConvertsEveryRubyZipIntoItsAuthorFolder()
+        Dim outDir As String = RunAozoraZen(False)
         Assert.Equal({Path.Combine(outDir, "夏目漱石", "[夏目漱石] 吾輩は猫である.ePub")}, Directory.GetFiles(Path.Combine(outDir, "夏目漱石")))
         Assert.Contains("<p>　名前はまだ無い。</p>", Text(Entries(Directory.GetFiles(Path.Combine(outDir, "夏目漱石"))(0)), "content/index_0001.xhtml"))
         Dim l As String = File.ReadAllText(Path.Combine(outDir, "log.txt"), SJis)
         Assert.Contains("選択圧縮ファイル=neko.txt", l)
         Assert.Contains("出力ファイル:[夏目漱石] 吾輩は猫である.ePub", l)
         Assert.DoesNotContain("neko_2.zip", l)
+    End Sub
+
+    <Fact>
+    Public Sub AozoraZenNamesMobiBooksMobi()
+        Dim books() As String = Directory.GetFiles(Path.Combine(RunAozoraZen(True), "夏目漱石"))
+        Assert.Equal("[夏目漱石] 吾輩は猫である.mobi", Path.GetFileName(books.Single))
+        Assert.Equal("BOOKMOBI", Encoding.ASCII.GetString(File.ReadAllBytes(books(0)), 60, 8))
     End Sub
 
     <Fact>
