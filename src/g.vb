@@ -1,5 +1,4 @@
 Option Explicit On
-Imports System.IO
 
 ''' <summary>
 ''' 全フォームで共有する設定と、プログラムの開始(Sub Main)
@@ -42,7 +41,7 @@ Public Module g
                 If frm.txtITitle.Text <> "" Then title = frm.txtITitle.Text & ":" & frm.txtTitle.Text
                 Dim author As String = frm.txtAuthor.Text
                 If frm.txtIAuthor.Text <> "" Then author = frm.txtIAuthor.Text & ":" & frm.txtAuthor.Text
-                If File.Exists(args(1)) Then File.Delete(args(1))
+                If IO.File.Exists(args(1)) Then IO.File.Delete(args(1))
                 frm.SaveEPubAndMobi(args(1), title, author, Nothing, Nothing, Ini.bMobi)
             End If
             frm.Dispose()
@@ -56,7 +55,7 @@ Public Module g
     ''' プログラムのあるフォルダ
     ''' </summary>
     Public Function GetAppPath() As String
-        Return Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
+        Return IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
     End Function
 
     ''' <summary>
