@@ -31,7 +31,7 @@ enum { LHA, ZIP, SEVENZIP, RAR };
 
 /* An open archive: its entries read at open time, and the search position */
 typedef struct {
-    int used, count, pos;
+    int used, fmt, count, pos;
     INDIVIDUALINFO *items;
     char wild[513];
 } ARC;
@@ -121,7 +121,8 @@ static int wild(const char *p, const char *s)
     return !*s;
 }
 
-/* UNZIP32 takes [ ] as a character class as well, which is why the caller has bZipKakko */
+/* "*.*" takes every name; UNZIP32 (and ZIP32J) take [ ] as a character class as well, which is why
+   the caller has bZipKakko */
 static int match(int fmt, const char *pat, const char *name)
 {
     if (!strcmp(pat, "*.*")) return 1;
@@ -164,6 +165,7 @@ static intptr_t open_archive(int fmt, const char *name)
         return 0;
     }
     r->used = 1;
+    r->fmt = fmt;
     return h + 1;
 }
 
@@ -187,7 +189,7 @@ static int find_next(int h, INDIVIDUALINFO *info)
     ARC *r = get(h);
     if (!r) return -1;
     while (r->pos < r->count)
-        if (wild(r->wild, r->items[r->pos++].szFileName) || !strcmp(r->wild, "*.*")) {
+        if (match(r->fmt, r->wild, r->items[r->pos++].szFileName)) {
             *info = r->items[r->pos - 1];
             return 0;
         }
@@ -306,7 +308,7 @@ static int add_files(struct archive *a, const char *rel, const char *pat, int re
         const char *base = strrchr(names[i], '/') ? strrchr(names[i], '/') + 1 : names[i];
         if (S_ISDIR(st.st_mode)) {
             if (recurse) ret = add_files(a, names[i], pat, recurse);
-        } else if (S_ISREG(st.st_mode) && (wild(pat, base) || !strcmp(pat, "*.*"))) {
+        } else if (S_ISREG(st.st_mode) && match(ZIP, pat, base)) {
             struct archive_entry *e = archive_entry_new();
             archive_entry_copy_stat(e, &st);
             archive_entry_set_pathname(e, names[i]);

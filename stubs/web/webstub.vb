@@ -107,8 +107,9 @@ Module WebStub
             Dim line As String = p.StandardOutput.ReadLine()
             If line Is Nothing Then Exit Do
             If Not line.Contains(vbTab) Then Continue Do
-            Dim surface As String = line.Split(vbTab)(0)
-            Dim f() As String = line.Split(vbTab)(1).Split(","c)
+            Dim cols() As String = line.Split(vbTab)
+            Dim surface As String = cols(0)
+            Dim f() As String = cols(1).Split(","c)
             Dim reading As String = surface
             If f.Length > 7 AndAlso f(7) <> "*" Then reading = f(7)
             Dim hira As New StringBuilder
