@@ -466,7 +466,9 @@ Public Class CAozora
             If Not vals(0).Contains("ここから") Then Return False
             Dim s As String = vals(0).Replace("ここから", "").Replace("天より", "").Replace("本文より", "").Replace("地より", "")
             If s.Contains("字下げ") Then
-                Dim iNumLine As Integer = cALine.GetNum(s.Replace("字下げ", ""))
+                ' The indent is the number before "、"; "２字下げ、折り返して３字下げ" gives 2.
+                Dim iNumLine As Integer = cALine.GetNum(s.Split("、"c)(0).Replace("字下げ", ""))
+                If iNumLine = -1 Then iNumLine = cALine.GetNum(s.Replace("字下げ", ""))
                 If iNumLine = -1 Then Return False
                 Me.Root.Indent = iNumLine
                 Me.Parent.Indent = Me.Root.Indent
@@ -1060,15 +1062,18 @@ Public Class CAozora
                 End If
                 ' For a reading, the loop advances i through the base cells and then steps back to
                 ' the last base cell, so the next cell is written by the next pass as its own cell.
-                If c.BaseCount > 0 Then
+                ' In RubyMode 0 a dotted cell outside a base is written as a one-cell reading of its dot.
+                If c.BaseCount > 0 Or (c.dot <> "" And Me.Root.RubyMode = 0) Then
                     Dim rubi As String = c.Rubi
+                    Dim iBase As Integer = c.BaseCount
+                    If iBase = 0 Then rubi = c.dot : iBase = 1
                     ' RubyMode 0 writes ruby markup. The rp parentheses are shown by readers
                     ' without ruby support, half-width when bRubyHan is set and full-width
                     ' otherwise.
                     If Me.Root.RubyMode = 0 Then
                         ret.Append("<ruby>")
                         ret.Append("<rb>")
-                        For k As Integer = 1 To c.BaseCount
+                        For k As Integer = 1 To iBase
                             ret.Append(c.s)
                             i += 1
                             If i < AChars.Count Then c = CType(AChars(i), cAChar)
@@ -1094,7 +1099,7 @@ Public Class CAozora
                         ret.Append("</ruby>")
                     ElseIf Me.Root.RubyMode >= 1 Then
                         Dim strBase As String = ""
-                        For k As Integer = 1 To c.BaseCount
+                        For k As Integer = 1 To iBase
                             strBase &= c.s
                             If c.Gaiji <> "" Then
                                 If Me.Root.bRubyHan Then
@@ -1140,7 +1145,7 @@ Public Class CAozora
                 ' Children are emitted just after cell Pos-1, which is where they stood in the
                 ' source. A child with Pos 0 never matches here.
                 For Each dotLine As cALine In Me.Children
-                    If Not dotLine.Enabled Then Continue For
+                    If Not dotLine.Enabled Or dotLine.Picture <> "" Then Continue For
                     If Not dotLine.Pos = i + 1 Then Continue For
                     ' An enabled child without ChangeText is written recursively, without a
                     ' newline, inside full-width parentheses. This is how unhandled annotations

@@ -1362,7 +1362,7 @@ ByVal FontFace As String, ByVal FontSize As String) As String
             .WriteLine("  margin-top: " & marTop & ";")
             .WriteLine("  margin-bottom: " & marBottom & ";")
             .WriteLine("  margin-left: 0em;")
-            .WriteLine("  margin-right: " & marRight & "em;")
+            .WriteLine("  margin-right: " & marRight & ";")
             .WriteLine("}")
             .WriteLine("p.center {")
             .WriteLine("  text-align: center;")
@@ -1525,7 +1525,7 @@ ByVal FontFace As String, ByVal FontSize As String) As String
                     ' A missing image leaves its file name as a plain paragraph and is reported to
                     ' the log, when one is given, and to the console.
                     If fig Is Nothing Then
-                        w.WriteLine("<p>" & File & "</P>")
+                        w.WriteLine("<p>" & File & "</p>")
                         If Not log Is Nothing Then log.WriteLine(vbTab & "挿絵不明=" & File)
                         Console.WriteLine("　挿絵不明=" & File)
                     Else

@@ -149,6 +149,32 @@ Public Class ArcTests
         Assert.Contains("<p>　名前はまだ無い。</p>", page)
     End Sub
 
+    <Fact>
+    Public Sub NotesAreWrittenAsWellFormedPages()
+        Dim dir As String = NewDir()
+        Picture(Path.Combine(dir, "fig3.png"), 64, 32, Color.Red)
+        Picture(Path.Combine(dir, "fig4.png"), 64, 32, Color.Blue)
+        Dim f As frmMain = NewMain()
+        Assert.True(f.SetInputFile(WriteSJis(Path.Combine(dir, "neko.txt"), "吾輩は猫である", "夏目漱石", "", "　猫が好き［＃「猫が好き」に傍点］。",
+            "［＃ここから２字下げ、折り返して３字下げ］", "　折り返す段落。", "［＃ここで字下げ終わり］",
+            "三枚目。［＃挿絵（fig3.png、横64×縦32）入る］", "四枚目。<img src=""fig4.png"">", "［＃挿絵（none.png）入る］"), f.txtText))
+        Dim e As Dictionary(Of String, Byte()) = Save(f, dir)
+        Dim pages As New StringBuilder
+        For Each k As String In e.Keys.Where(Function(n) n.StartsWith("content/index_"))
+            Xml.Linq.XDocument.Parse(Text(e, k))
+            pages.Append(Text(e, k))
+        Next
+        Dim all As String = pages.ToString
+        Assert.Contains("<p>　<ruby><rb>猫</rb><rp>(</rp><rt>・</rt><rp>)</rp></ruby><ruby><rb>が</rb>", all)
+        Assert.Contains("<ruby><rb>き</rb><rp>(</rp><rt>・</rt><rp>)</rp></ruby>。</p>", all)
+        Assert.Contains("<p class=""left2"">　折り返す段落。</p>", all)
+        Assert.Contains("<p>三枚目。</p>", all)
+        Assert.Contains("<p>四枚目。</p>", all)
+        Assert.True(e.ContainsKey("content/resources/img0002.jpg"))
+        Assert.Contains("<p>none.png</p>", all)
+        Assert.Contains("  margin-right: 0em;", Text(e, "content/resources/index_0.css"))
+    End Sub
+
     ''' <summary>入力フォルダ(サブフォルダに_rubyのzip、直下にもう一つのzip)を青空・全で変換し、出力フォルダを返す</summary>
     Private Function RunAozoraZen(ByVal bMobi As Boolean) As String
         Dim dir As String = NewDir(), inDir As String = Path.Combine(dir, "in"), outDir As String = Path.Combine(dir, "out")

@@ -31,6 +31,12 @@ Public Class NotationTests
         Assert.Contains("*字下げ*=2" & Environment.NewLine & "二行目", f.txtText.Text)
     End Sub
 
+    <Fact>
+    Public Sub DotsStayPlainOutsideRubyMode0()
+        Dim f As frmMain = OpenText(1, "猫が好き［＃「好き」に傍点］。")
+        Assert.Contains("|0:猫が好き。|", Rendered(f))
+    End Sub
+
     <Theory>
     <InlineData(0)>
     <InlineData(1)>
