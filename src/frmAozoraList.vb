@@ -370,10 +370,10 @@ NetxFile:
                         End If
                         objmMain.SaveEPubAndMobi(g.YenMark(Dir) & File, Title, Author, objmMain.ProgressBar1, Nothing, CBool(g.Ini.bMobi))
                     End If
+                    ' tmp.zip is removed after every download so the next one starts from a fresh
+                    ' file.
+                    Kill(InputFile)
                 End If
-                ' tmp.zip is removed after every item so the next download starts from a fresh
-                ' file.
-                Kill(InputFile)
             End With
             ' The top display line is removed per item so the queue shrinks as work finishes;
             ' SelectList is cleared only after the loop.

@@ -229,7 +229,7 @@ Public Class frmRss
     End Sub
 
 
-    Private Sub _TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtTitle.TextChanged, txtStart.TextChanged, txtEnd.TextChanged
+    Private Sub _TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtTitle.TextChanged, txtUrl.TextChanged, txtStart.TextChanged, txtEnd.TextChanged
         If bBusy Then Exit Sub
         Me.SetButton(True)
         ' A bold group font marks unsaved edits in the fields.

@@ -6,10 +6,15 @@ Public Class WebStand
     Private proc As Diagnostics.Process
 
     Public Sub New()
+        Me.New("")
+    End Sub
+
+    ''' <summary>siteフォルダを指定して起こす(空なら見本のサイト)</summary>
+    Friend Sub New(ByVal site As String)
         Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
         l.Start() : Port = CType(l.LocalEndpoint, Net.IPEndPoint).Port : l.Stop()
         Dim exe As String = Path.Combine(g.GetAppPath(), "..", "..", "..", "..", "stubs", "web", "bin", "Debug", "net48", "webstub.exe")
-        Dim psi As New Diagnostics.ProcessStartInfo("mono", """" & Path.GetFullPath(exe) & """ " & Port)
+        Dim psi As New Diagnostics.ProcessStartInfo("mono", """" & Path.GetFullPath(exe) & """ " & Port & If(site = "", "", " """ & site & """"))
         psi.UseShellExecute = False : psi.RedirectStandardOutput = True
         proc = Diagnostics.Process.Start(psi)
         proc.BeginOutputReadLine()
@@ -121,10 +126,11 @@ Public Class WebTests
                                   For Each s As String In dlg.lstRss.Items : listed.Add(s) : Next
                                   dlg.lstRss.SelectedIndex = 1
                                   dlg.btnDelete.PerformClick()
-                                  dlg.txtUrl.Text = FEED : dlg.txtTitle.Text = "二つめ"
+                                  ' url を後に打っても追加・更新が押せる
+                                  dlg.txtTitle.Text = "二つめ" : dlg.txtUrl.Text = FEED
                                   dlg.btnAppend.PerformClick()
                                   dlg.lstRss.SelectedIndex = 1
-                                  dlg.txtTitle.Text = "見本 夕刊"
+                                  dlg.txtUrl.Text = "" : dlg.txtTitle.Text = "見本 夕刊" : dlg.txtUrl.Text = FEED
                                   dlg.btnUpdate.PerformClick()
                                   dlg.ExecRss()
                                   dlg.Close()
@@ -148,9 +154,8 @@ Public Class WebTests
         GetType(Windows.Forms.Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lst, {EventArgs.Empty})
     End Sub
 
-    <Fact>
-    Public Sub AozoraDownloaderQueuesWorksAndWritesBooks()
-        Dim f As frmMain = StartMain()
+    ''' <summary>青空ダウンローダーで夏目漱石の二作(坊っちゃん、吾輩は猫である)を順に積む</summary>
+    Private Function QueueTwoWorks(ByVal f As frmMain) As frmAozoraList
         f.AozoraCard.Init()
         g.Ini.OutputZenPath = NewDir()
         Dim dlg As New frmAozoraList
@@ -168,6 +173,13 @@ Public Class WebTests
         dlg.lstTitle.SetSelected(0, True)
         dlg.btnSelect.PerformClick()
         Assert.Equal({"[夏目 漱石] 坊っちゃん (旧字旧仮名、作品ID：2)", "[夏目 漱石] 吾輩は猫である (新字新仮名、作品ID：1)"}, dlg.lstSelect.Items.Cast(Of String).ToArray)
+        Return dlg
+    End Function
+
+    <Fact>
+    Public Sub AozoraDownloaderQueuesWorksAndWritesBooks()
+        Dim f As frmMain = StartMain()
+        Dim dlg As frmAozoraList = QueueTwoWorks(f)
         dlg.btnExec.PerformClick()
         Assert.Equal(0, dlg.lstSelect.Items.Count)
         Dim dir As String = Path.Combine(g.Ini.OutputZenPath, "夏目 漱石")
@@ -175,6 +187,24 @@ Public Class WebTests
         Assert.Contains("名前はまだ無い", EPubText(Path.Combine(dir, "[夏目 漱石] 吾輩は猫である (新字新仮名、作品ID：1).epub")))
         dlg.Close()
         f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub AozoraDownloaderGoesOnAfterAFailedDownload()
+        Dim site As String = NewDir()
+        FileIO.FileSystem.CopyDirectory(Path.Combine(g.GetAppPath(), "..", "..", "..", "..", "stubs", "web", "site"), site)
+        IO.File.Delete(Path.Combine(site, "www.aozora.gr.jp", "cards", "000001", "files", "2_ruby_2.zip"))
+        Using stand As New WebStand(site)
+            Dim f As frmMain = StartMain(port:=stand.Port)
+            Dim dlg As frmAozoraList = QueueTwoWorks(f)
+            dlg.btnExec.PerformClick()
+            Assert.Equal(0, dlg.lstSelect.Items.Count)
+            Dim books() As String = Directory.GetFiles(Path.Combine(g.Ini.OutputZenPath, "夏目 漱石"))
+            Assert.Equal("[夏目 漱石] 吾輩は猫である (新字新仮名、作品ID：1).epub", Path.GetFileName(books.Single))
+            Assert.Contains("名前はまだ無い", EPubText(books(0)))
+            dlg.Close()
+            f.Close()
+        End Using
     End Sub
 
     <Fact>
