@@ -516,7 +516,7 @@ ByVal lpdwWriteSize As UInt32 _
     ''' <param name="dwSize">使用しない</param>
     ''' <returns>0なら成功 </returns>
     ''' <remarks></remarks>
-    Public Shared Function Melt(ByVal ArcMode As eArcMode, ByVal hwnd As IntPtr, ByVal szCmdLine As String, ByVal szOutput As String, ByVal dwSize As Int32) As Int32
+    Public Shared Function Melt(ByVal ArcMode As eArcMode, ByVal hwnd As IntPtr, ByVal szCmdLine As String, ByVal szOutput As System.Text.StringBuilder, ByVal dwSize As Int32) As Int32
         ' Hands the command line to the selected library and returns its code unchanged. For File
         ' no Case matches and 0 is returned.
         Select Case ArcMode
@@ -543,7 +543,7 @@ ByVal lpdwWriteSize As UInt32 _
     ''' <param name="dwSize">使用しない</param>
     ''' <returns>0なら成功</returns>
     ''' <remarks></remarks>
-    Public Shared Function Compress(ByVal ArcMode As eArcMode, ByVal hwnd As IntPtr, ByVal szCmdLine As String, ByVal szOutput As String, ByVal dwSize As Int32) As Int32
+    Public Shared Function Compress(ByVal ArcMode As eArcMode, ByVal hwnd As IntPtr, ByVal szCmdLine As String, ByVal szOutput As System.Text.StringBuilder, ByVal dwSize As Int32) As Int32
         ' Differs from Melt only for Zip, which goes to ZipJ.Zip. For Lha, 7-Zip and Rar the calls
         ' are identical to Melt, so the command string alone decides what those libraries do.
         Select Case ArcMode
@@ -568,7 +568,7 @@ ByVal lpdwWriteSize As UInt32 _
     ''' <param name="dwSize">使用しない</param>
     ''' <returns>0なら成功</returns>
     ''' <remarks></remarks>
-    Public Shared Function CompressEX(ByVal ArcMode As eArcMode, ByVal hwnd As IntPtr, ByVal szCmdLine As String, ByVal szOutput As String, ByVal dwSize As Int32) As Int32
+    Public Shared Function CompressEX(ByVal ArcMode As eArcMode, ByVal hwnd As IntPtr, ByVal szCmdLine As String, ByVal szOutput As System.Text.StringBuilder, ByVal dwSize As Int32) As Int32
         ' For Zip the command goes to ZipE.ZpArchive with Nothing as the third argument, so
         ' szOutput and dwSize are not passed in that case. The other formats match Compress.
         Select Case ArcMode

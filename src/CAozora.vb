@@ -172,13 +172,13 @@ Public Class CAozora
                     If SetEnd(vals) Then Exit Sub
                     If SetKuntenOkurigana(vals) Then Exit Sub
                     If SetMushii(vals) Then Exit Sub
-                    ' Both "ママ" forms pass the quoted text's length and the reading "ママ" to
-                    ' Parent.SetRubi. The annotation node itself is then disabled.
+                    ' Both "ママ" forms give the quoted text, which ends just before this node, the
+                    ' reading "ママ" through SetRubi. The annotation node itself is then disabled.
                     If vals.Length > 1 Then
-                        If vals(0).Contains("ママ") Then Parent.SetRubi(Pos - 1, Pos - vals(1).Length, "ママ") : Enabled = False : Exit Sub
+                        If vals(0).Contains("ママ") Then SetRubi(Pos - vals(1).Length, Pos - 1, "ママ") : Enabled = False : Exit Sub
                     End If
                     If vals.Length > 2 AndAlso vals(0).Contains("注記") AndAlso vals(2).Contains("ママ") Then
-                        Parent.SetRubi(Pos - 1, Pos - vals(1).Length, "ママ") : Enabled = False : Exit Sub
+                        SetRubi(Pos - vals(1).Length, Pos - 1, "ママ") : Enabled = False : Exit Sub
                     End If
                     ' Three textual forms mark an image: text starting "挿絵", text ending "入る", or
                     ' text containing ".png）" or ".jpg）". If GetFilename returns an empty name,
@@ -1661,7 +1661,8 @@ Public Class CAozora
             Application.DoEvents()
             If bCancel Then Exit For
 
-            rProgressBar.Value += 1
+            ' A linked page read by ReadHtml leaves the bar at its own length, possibly full.
+            If rProgressBar.Value < rProgressBar.Maximum Then rProgressBar.Value += 1
             Application.DoEvents()
             ' Only titles longer than three characters are checked, which keeps the four-character
             ' Substring in range.
@@ -1708,17 +1709,20 @@ Public Class CAozora
                         Me.Lines.Add(curItem)
                     Else
                         Dim rssDate As DateTime
-                        ' The feed-level RssPubDate is parsed here, not the item's own date.
-                        If DateTime.TryParse(Me.RssPubDate, rssDate) Then
-                            strHtmlActiveStart = Me.HtmlActiveStart.Replace("%d0", rssDate.ToString("yy-MM-dd"))
-                            strHtmlActiveEnd = Me.HtmlActiveEnd.Replace("%d0", rssDate.ToString("yy-MM-dd"))
-                            strHtmlActiveStart = Me.HtmlActiveStart.Replace("%d1", rssDate.ToString("yy/MM/dd"))
-                            strHtmlActiveEnd = Me.HtmlActiveEnd.Replace("%d1", rssDate.ToString("yy/MM/dd"))
-                        End If
                         ' The working markers passed implicitly to ReadHtml are rebuilt from the
-                        ' configured values, with "%t" replaced by the item title.
-                        strHtmlActiveStart = Me.HtmlActiveStart.Replace("%t", obj.Title)
-                        strHtmlActiveEnd = Me.HtmlActiveEnd.Replace("%t", obj.Title)
+                        ' configured values, each replacement applied to the result of the one
+                        ' before. The feed-level RssPubDate is parsed here, not the item's own date.
+                        strHtmlActiveStart = Me.HtmlActiveStart
+                        strHtmlActiveEnd = Me.HtmlActiveEnd
+                        If DateTime.TryParse(Me.RssPubDate, rssDate) Then
+                            strHtmlActiveStart = strHtmlActiveStart.Replace("%d0", rssDate.ToString("yy-MM-dd"))
+                            strHtmlActiveEnd = strHtmlActiveEnd.Replace("%d0", rssDate.ToString("yy-MM-dd"))
+                            strHtmlActiveStart = strHtmlActiveStart.Replace("%d1", rssDate.ToString("yy/MM/dd"))
+                            strHtmlActiveEnd = strHtmlActiveEnd.Replace("%d1", rssDate.ToString("yy/MM/dd"))
+                        End If
+                        ' "%t" is replaced by the item title.
+                        strHtmlActiveStart = strHtmlActiveStart.Replace("%t", obj.Title)
+                        strHtmlActiveEnd = strHtmlActiveEnd.Replace("%t", obj.Title)
                         Dim marge As ArrayList = Me.ReadHtml(rOwner, temp, obj.Link, rProgressBar, txtBox)
                         ' Greater than 1 for the same reason as in ReadUnkown: the first returned
                         ' line is always the empty starting line.
@@ -2054,10 +2058,10 @@ Public Class CAozora
                                             End If
                                             Continue For
                                         End If
-                                        ' Any source without "http:" gets everything up to and
-                                        ' including the last "/" of htmlUrl prefixed. For example,
-                                        ' page ".../a/b.html" with "c.png" gives ".../a/c.png".
-                                        If Not img.Contains("http:") Then
+                                        ' Any source without "http:" or "https:" gets everything up
+                                        ' to and including the last "/" of htmlUrl prefixed. For
+                                        ' example, page ".../a/b.html" with "c.png" gives ".../a/c.png".
+                                        If Not img.Contains("http:") And Not img.Contains("https:") Then
                                             Dim im As Integer = InStrRev(htmlUrl, "/")
                                             If im > 0 Then
                                                 img = htmlUrl.Substring(0, im) & img
@@ -2248,7 +2252,7 @@ exit_do:
                 ' unchanged.
                 If bCDATA Then
                     txt2 &= w
-                    If txt2.Length > 3 Then
+                    If txt2.Length >= 3 Then
                         If txt2.Substring(txt2.Length - 3) = "]]>" Then
                             txt2 = txt2.Substring(0, txt2.Length - 3)
                             bCDATA = False
@@ -2750,7 +2754,8 @@ exit_do:
 
     ''' <summary>
     ''' Loads an image either from the folder of OpenPath or from inside the archive at OpenPath.
-    ''' Returns Nothing when the file cannot be opened or extracted.
+    ''' Returns Nothing when the file cannot be opened, extracted or decoded. The image is copied
+    ''' into a new Bitmap, so it does not depend on the stream that is closed here.
     ''' </summary>
     Public Shared Function GetFigure(ByRef rOwner As frmMain, ByVal ArcMode As Arc.eArcMode, ByVal OpenPath As String, ByVal PictureFile As String, ByVal ArcLen As Long, ByVal bZipKakko As Boolean) As Bitmap
         Dim fileImage As Bitmap = Nothing
@@ -2762,7 +2767,13 @@ exit_do:
             Catch ex As Exception
                 Return Nothing
             End Try
-            fileImage = System.Drawing.Image.FromStream(fns)
+            Try
+                Using img As Image = System.Drawing.Image.FromStream(fns)
+                    fileImage = New Bitmap(img)
+                End Using
+            Catch ex As Exception
+                fileImage = Nothing
+            End Try
             fns.Close()
             fns.Dispose()
         Else
@@ -2779,7 +2790,9 @@ exit_do:
             Else
                 Dim fs As New System.IO.MemoryStream(buff)
                 Try
-                    fileImage = System.Drawing.Image.FromStream(fs)
+                    Using img As Image = System.Drawing.Image.FromStream(fs)
+                        fileImage = New Bitmap(img)
+                    End Using
                 Catch ex As Exception
                     fileImage = Nothing
                 End Try

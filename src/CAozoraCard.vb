@@ -86,10 +86,8 @@ Public Class CAozoraCard
     Public Num As String = ""
     Public Memo As String = ""
     ''' <summary>
-    ''' CreationDate has no initial value, and neither it nor Book is reset by GetAozoraList or
-    ''' LoadInfo; the parser sets Book only while it is empty, so Book keeps the first card's value
-    ''' until LoadInfo reads a [Book] section. SaveInfo writes an empty line while CreationDate is
-    ''' Nothing.
+    ''' CreationDate has no initial value; GetAozoraList and LoadInfo reset it and Book with the
+    ''' other fields. SaveInfo writes an empty line while CreationDate is Nothing.
     ''' </summary>
     Public CreationDate As String
     Public Book As String = ""
@@ -105,8 +103,10 @@ Public Class CAozoraCard
         ' Streams the response body to filename in BUFF_SIZE chunks; FileMode.Create truncates an
         ' existing file. Any exception, including an HTTP error status thrown by GetResponse,
         ' gives False with the message in ErrMsg, which is cleared first so a success leaves it
-        ' empty.
+        ' empty. A failure while reading the body closes the file and the response.
         ErrMsg = ""
+        Dim res As HttpWebResponse = Nothing
+        Dim fs As FileStream = Nothing
         Try
             Dim req As HttpWebRequest = System.Net.WebRequest.Create(url)
             If bProxy Then
@@ -114,8 +114,8 @@ Public Class CAozoraCard
                 proxy.Credentials = New System.Net.NetworkCredential(ProxyID, ProxyPW)
                 req.Proxy = proxy
             End If
-            Dim res As HttpWebResponse = req.GetResponse()
-            Dim fs As New FileStream(filename, FileMode.Create, FileAccess.Write)
+            res = req.GetResponse()
+            fs = New FileStream(filename, FileMode.Create, FileAccess.Write)
             Dim st As Stream = res.GetResponseStream
             Dim readSize As Integer
             ' Read may return fewer bytes than asked, so only readSize bytes are written; a zero
@@ -133,6 +133,8 @@ Public Class CAozoraCard
             fs.Dispose()
         Catch ex As Exception
             ErrMsg = ex.Message.ToString
+            If fs IsNot Nothing Then fs.Close()
+            If res IsNot Nothing Then res.Close()
             Return False
         End Try
         Return True
@@ -147,9 +149,9 @@ Public Class CAozoraCard
         ' Returns an attribute's value from a tag string. prp is found ignoring case, and scanning
         ' starts at pos + prp.Length - 1, which as a zero-based index is the character just after
         ' prp. Double quotes toggle quoted mode and are dropped; outside quotes a space or ">"
-        ' ends the value. Example: tag <img src="a b.jpg"> with prp "src=" gives pos 6, so the
-        ' scan starts at index 9, the opening quote, and returns a b.jpg. A missing prp returns
-        ' "".
+        ' ends the value, and a "/" just before that ">" is dropped. Example: tag <img src="a
+        ' b.jpg"> with prp "src=" gives pos 6, so the scan starts at index 9, the opening quote,
+        ' and returns a b.jpg. A missing prp returns "".
         Dim lp, pos As Integer
         Dim txt As String
         Dim s As String
@@ -177,7 +179,7 @@ Public Class CAozoraCard
                             If be = False Then
                                 Exit For
                             Else
-                                txt = txt.Substring(0, txt.Length - 2)
+                                txt = txt.Substring(0, txt.Length - 1)
                                 Exit For
                             End If
                         Else
@@ -195,17 +197,19 @@ Public Class CAozoraCard
     ''' <param name="url">URL</param>
     ''' <returns></returns>
     Public Function DownloadImage(ByVal url As String) As Bitmap
-        ' A fresh temp file receives the bytes and Bitmap loads from that path; a failed download
-        ' or unreadable image data both return Nothing, with a reason in ErrMsg only for the
-        ' download case.
+        ' A fresh temp file receives the bytes, and Bitmap loads from a copy of them in memory so
+        ' the temp file can be deleted; a failed download or unreadable image data both return
+        ' Nothing, with a reason in ErrMsg only for the download case.
         Dim filename As String = IO.Path.GetTempFileName
         If Download(url, filename) Then
             Try
-                Dim img As Bitmap = New Bitmap(filename)
+                Dim img As Bitmap = New Bitmap(New MemoryStream(IO.File.ReadAllBytes(filename)))
+                IO.File.Delete(filename)
                 Return img
             Catch ex As Exception
             End Try
         End If
+        IO.File.Delete(filename)
         Return Nothing
     End Function
     ''' <summary>
@@ -251,10 +255,9 @@ Public Class CAozoraCard
         ' into ASCII ones. Each field keeps its first match, except CreationDate, which takes the
         ' last.
         Dim arr As New ArrayList
-        ' Book and CreationDate are left as they were.
         Author = "" : AuthorRoma = "" : AuthorReading = ""
         Title = "" : TitleReading = "" : SubTitle = "" : SubTitleReading = ""
-        Publisher = "" : Kana = "" : Num = "" : Memo = ""
+        Publisher = "" : Kana = "" : Num = "" : Memo = "" : Book = "" : CreationDate = ""
 
         Try
             Dim line As String
@@ -591,11 +594,9 @@ Public Class CAozoraCard
         ' False after they were cleared.
         If System.IO.File.Exists(infoFile) = False Then Return False
 
-        ' Book and CreationDate are not cleared, so they keep earlier values when the file lacks
-        ' those sections.
         Author = "" : AuthorRoma = "" : AuthorReading = ""
         Title = "" : TitleReading = "" : SubTitle = "" : SubTitleReading = ""
-        Publisher = "" : Kana = "" : Num = "" : Memo = ""
+        Publisher = "" : Kana = "" : Num = "" : Memo = "" : Book = "" : CreationDate = ""
 
         Dim sr As System.IO.StreamReader
         Try
@@ -772,9 +773,10 @@ Public Class CAozoraCard
                 sr.Close()
                 resSt.Close()
                 AppendImageTag(arr, txt)
-                ' The returned href is used as it stands as the next request URL.
+                ' The returned href, often relative, is resolved against the page just read.
                 strURL = GetPagnNextLink(txt, AmazonNextID)
                 If strURL = "" Then Exit For
+                strURL = New Uri(req.RequestUri, strURL).AbsoluteUri
             Next
             Return arr
         Catch ex As Exception
@@ -903,11 +905,11 @@ Public Class CAozoraCard
                             ' GetSubText takes a zero-based start, and InStr is one-based, so
                             ' adding the attribute name's length minus one lands just after "=",
                             ' e.g. posSrc + 3 for "src=" and posHgh + 6 for "height=". Width and
-                            ' height are kept as attribute text.
+                            ' height are kept as attribute text, and are empty when the tag lacks them.
                             sTag.src = GetSubText(tag, posSrc + 3)
                             sTag.alt = GetSubText(tag, posAlt + 3)
-                            sTag.width = GetSubText(tag, posWdh + 5)      '2012/09/29 追加
-                            sTag.height = GetSubText(tag, posHgh + 6)     '2012/09/29 追加
+                            sTag.width = If(posWdh = 0, "", GetSubText(tag, posWdh + 5))      '2012/09/29 追加
+                            sTag.height = If(posHgh = 0, "", GetSubText(tag, posHgh + 6))     '2012/09/29 追加
                             sTag.Title = "不明"
                             tags.Add(sTag)
                             tmpTitleFlg = True
@@ -995,7 +997,10 @@ Public Class CAozoraCard
                 req.Proxy = proxy
             End If
             Dim res As HttpWebResponse = req.GetResponse()
-            Dim img As Drawing.Image = Drawing.Image.FromStream(res.GetResponseStream)
+            ' The image is copied so the response can be closed and its connection released.
+            Dim src As Drawing.Image = Drawing.Image.FromStream(res.GetResponseStream)
+            Dim img As Drawing.Image = New Bitmap(src)
+            src.Dispose() : res.Close()
             Return img
         Catch ex As Exception
         End Try

@@ -137,9 +137,9 @@ Public Class CImageConv
             x1dblColor(x1, 0) = x1dblColor(x1, 1)
             x1dblColor(x1, Height + 1) = x1dblColor(x1, Height)
         Next
-        ' Copies the edge columns into the left and right padding columns, for padded rows 0
-        ' through Height - 1.
-        For y1 = 0 To Height - 1
+        ' Copies the edge columns into the left and right padding columns, for padded rows 1
+        ' through Height, which hold the real rows.
+        For y1 = 1 To Height
             'ROW Fisrt
             x1dblColor(0, y1) = x1dblColor(1, y1)
             x1dblColor(Width + 1, y1) = x1dblColor(Width, y1)
@@ -562,7 +562,7 @@ Public Class CImageConv
                     ' that holds it.
                     SepNo = iLineByte * j + (i * Depth) \ 8
                     If GrayMode = 3 Then
-                        iGray = RGB2Gray(SrcBuff(BitmapNo), SrcBuff(BitmapNo + 1), SrcBuff(BitmapNo + 2))
+                        iGray = RGB2Gray(SrcBuff(BitmapNo + 2), SrcBuff(BitmapNo + 1), SrcBuff(BitmapNo))
                     Else
                         iGray = SrcBuff(BitmapNo + GrayMode)
                     End If
@@ -598,7 +598,7 @@ Public Class CImageConv
                                 TempBuff(SepNo) = CByte(TempBuff(SepNo) Or TempNo)
                             End If
                         Case Else
-                            TempBuff(SepNo) = SrcBuff(BitmapNo)
+                            TempBuff(SepNo) = iGray
                     End Select
                 Next i
             Next j
@@ -609,7 +609,7 @@ Public Class CImageConv
 
     ''' <summary>
     ''' Only creating the file is guarded, and a failure there returns False. Encoding runs in the
-    ''' stream overload, and the stream is closed and disposed once that overload returns.
+    ''' stream overload, and the stream is closed and disposed once that overload returns or throws.
     ''' </summary>
     Public Shared Function SaveImage(ByVal Filename As String, ByRef img As Bitmap, ByVal mime As CImageConv.eMime, ByVal Quality As Integer, ByVal Depth As Integer, ByVal Dither As eディザ, ByVal GrayMode As Integer, ByVal Ganme As Single, ByVal bSharp As Boolean) As Boolean
         Dim fn As FileStream
@@ -620,9 +620,12 @@ Public Class CImageConv
         Catch ex As System.Exception
             Return False
         End Try
-        ret = SaveImage(fn, img, mime, Quality, Depth, Dither, GrayMode, Ganme, bSharp)
-        fn.Close()
-        fn.Dispose()
+        Try
+            ret = SaveImage(fn, img, mime, Quality, Depth, Dither, GrayMode, Ganme, bSharp)
+        Finally
+            fn.Close()
+            fn.Dispose()
+        End Try
         Return ret
     End Function
     ''' <summary>
@@ -656,7 +659,7 @@ Public Class CImageConv
 
     End Function
     ''' <summary>
-    ''' Runs the same conversion and encoding into a MemoryStream and returns that stream's buffer.
+    ''' Runs the same conversion and encoding into a MemoryStream and returns the encoded bytes.
     ''' The caller's bitmap is left untouched.
     ''' </summary>
     Public Shared Function GetSaveImageBuff(ByRef img As Bitmap, ByVal mime As CImageConv.eMime, ByVal Quality As Integer, ByVal Depth As Integer, ByVal Dither As eディザ, ByVal GrayMode As Integer, ByVal Ganme As Single, ByVal bSharp As Boolean) As Byte()
@@ -682,7 +685,7 @@ Public Class CImageConv
         ImgParam.Dispose()
 
         fn.Close()
-        Return fn.GetBuffer
+        Return fn.ToArray
 
     End Function
 

@@ -48,9 +48,10 @@ Public Class CTextConv
     End Function
 
     ''' <summary>
-    ''' Returns the IME reading of AText, or AText itself when it is empty or the window has no
-    ''' input context. Only the first candidate survives: the decoded text runs from the first
-    ''' candidate onward, and TrimNullChar cuts it at the first null, which ends that candidate.
+    ''' Returns the IME reading of AText, or AText itself when it is empty, the window has no
+    ''' input context or the IME has no reading for it. Only the first candidate survives: the
+    ''' decoded text runs from the first candidate onward, and TrimNullChar cuts it at the first
+    ''' null, which ends that candidate.
     ''' Kanji2Yomi calls this only for full-width runs and catches any exception, leaving the run as
     ''' it was.
     ''' </summary>
@@ -73,6 +74,11 @@ Public Class CTextConv
         ' same hKL, context and flag are passed in both calls, so the second call fills exactly
         ' what the first measured.
         iBufLen = ImmGetConversionList(hKL, hContext, AText, IntPtr.Zero, 0, CTextConv.GCL_REVERSECONVERSION)
+        ' Size 0 means the IME has no reading for the text, which is then given back unchanged.
+        If iBufLen = 0 Then
+            ImmReleaseContext(hWnd, hContext)
+            Return AText
+        End If
         pCL = System.Runtime.InteropServices.Marshal.AllocHGlobal(iBufLen)
         CTextConv.ImmGetConversionList(hKL, hContext, AText, pCL, iBufLen, CTextConv.GCL_REVERSECONVERSION)
         'Marshal

@@ -449,6 +449,8 @@ Public Class CMeCab
         Catch ex As Exception
             Return ""
         End Try
+        ' A tagger that cannot be made, e.g. without its dictionary, comes back as a null handle.
+        If p = IntPtr.Zero Then Return ""
 
         Dim tr As IO.StringReader = New System.IO.StringReader(txt)
         ' Each line of the input is parsed on its own. The loop stops once Peek returns -1 at the

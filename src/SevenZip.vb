@@ -36,7 +36,7 @@ Public Class SevenZip
     ''' SevenZip_Renamed name.
     ''' </summary>
     <System.Runtime.InteropServices.DllImport("7-ZIP32.DLL", EntryPoint:="SevenZip", CharSet:=System.Runtime.InteropServices.CharSet.Ansi)> _
-    Public Shared Function SevenZip_Renamed(ByVal hwnd As IntPtr, ByVal szCmdLine As String, ByVal szOutput As String, ByVal dwSize As Integer) As Integer
+    Public Shared Function SevenZip_Renamed(ByVal hwnd As IntPtr, ByVal szCmdLine As String, ByVal szOutput As System.Text.StringBuilder, ByVal dwSize As Integer) As Integer
     End Function
 
     ''' <summary>

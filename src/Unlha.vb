@@ -36,7 +36,7 @@ Public Class Unlha
     ''' member would break the binding.
     ''' </summary>
     <System.Runtime.InteropServices.DllImport("UNLHA32.DLL", CharSet:=System.Runtime.InteropServices.CharSet.Ansi)> _
-    Public Shared Function Unlha(ByVal hwnd As IntPtr, ByVal szCmdLine As String, ByVal szOutput As String, ByVal dwSize As Integer) As Integer
+    Public Shared Function Unlha(ByVal hwnd As IntPtr, ByVal szCmdLine As String, ByVal szOutput As System.Text.StringBuilder, ByVal dwSize As Integer) As Integer
     End Function
 
     ''' <summary>

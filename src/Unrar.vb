@@ -37,7 +37,7 @@ Public Class Unrar
     ''' different name.
     ''' </summary>
     <System.Runtime.InteropServices.DllImport("UNRAR32.DLL", EntryPoint:="Unrar", CharSet:=System.Runtime.InteropServices.CharSet.Ansi)> _
-    Public Shared Function Unrar_Renamed(ByVal hwnd As IntPtr, ByVal szCmdLine As String, ByVal szOutput As String, ByVal dwSize As Integer) As Integer
+    Public Shared Function Unrar_Renamed(ByVal hwnd As IntPtr, ByVal szCmdLine As String, ByVal szOutput As System.Text.StringBuilder, ByVal dwSize As Integer) As Integer
     End Function
 
     ''' <summary>

@@ -32,10 +32,11 @@ Public Class Unzip
     End Function
 
     ''' <summary>
-    ''' Runs the command text in szCmdLine, and dwSize is the size given for szOutput.
+    ''' Runs the command text in szCmdLine. The library writes its output text into szOutput, and
+    ''' dwSize is the capacity given for it.
     ''' </summary>
     <System.Runtime.InteropServices.DllImport("UNZIP32.DLL", CharSet:=System.Runtime.InteropServices.CharSet.Ansi)> _
-    Public Shared Function UnZip(ByVal hwnd As IntPtr, ByVal szCmdLine As String, ByVal szOutput As String, ByVal dwSize As Integer) As Integer
+    Public Shared Function UnZip(ByVal hwnd As IntPtr, ByVal szCmdLine As String, ByVal szOutput As System.Text.StringBuilder, ByVal dwSize As Integer) As Integer
     End Function
 
     ''' <summary>

@@ -4,10 +4,10 @@ Public Class ZipJ
     End Function
 
     ''' <summary>
-    ''' The ZIP archive is created by running the command text in szCmdLine, and dwSize is the size
-    ''' passed for szOutput.
+    ''' The ZIP archive is created by running the command text in szCmdLine. The library writes its
+    ''' output text into szOutput, and dwSize is the capacity passed for it.
     ''' </summary>
     <System.Runtime.InteropServices.DllImport("ZIP32J.DLL", CharSet:=System.Runtime.InteropServices.CharSet.Ansi)> _
-    Public Shared Function Zip(ByVal hwnd As IntPtr, ByVal szCmdLine As String, ByVal szOutput As String, ByVal dwSize As Integer) As Integer
+    Public Shared Function Zip(ByVal hwnd As IntPtr, ByVal szCmdLine As String, ByVal szOutput As System.Text.StringBuilder, ByVal dwSize As Integer) As Integer
     End Function
 End Class

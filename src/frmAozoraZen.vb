@@ -114,8 +114,14 @@ Public Class frmAozoraZen
         '再帰的に全てのファイルを処理する
         bExec = True
         ' Runs synchronously and returns either after every folder is done or as soon as bCancel
-        ' is seen.
-        ExecAozoraZen(log, g.Ini.InputZenPath, radRubyZip.Checked)
+        ' is seen. A folder or archive that cannot be read ends the run like a cancel, after its
+        ' message.
+        Try
+            ExecAozoraZen(log, g.Ini.InputZenPath, radRubyZip.Checked)
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation)
+            bCancel = True
+        End Try
         bExec = False
 
         'UIを元に戻す

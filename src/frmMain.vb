@@ -1175,6 +1175,9 @@ Partial Public Class frmMain
         '======================================================================
         If title = "" Then title = "unkown"
         If auther = "" Then auther = "unkown"
+        ' "&", "<", ">" and quotes in the names are written as XML entities.
+        title = System.Security.SecurityElement.Escape(title)
+        auther = System.Security.SecurityElement.Escape(auther)
         Dim metadataFile As String = tmpdir & "metadata.opf"
         Dim sw As StreamWriter
         Try
@@ -1185,7 +1188,7 @@ Partial Public Class frmMain
         End Try
         With sw
             .WriteLine("<?xml version=""1.0""  encoding=""UTF-8""?>")
-            .WriteLine("<package xmlns=""http://www.idpf.org/2007/opf"" version=""2.0"" unique-identifier=""calibre_id"">")
+            .WriteLine("<package xmlns=""http://www.idpf.org/2007/opf"" version=""2.0"" unique-identifier=""Txt2ePub_id"">")
             .WriteLine("<metadata xmlns:dc=""http://purl.org/dc/elements/1.1/"" xmlns:opf=""http://www.idpf.org/2007/opf"" xmlns:Txt2ePub=""http://author-blog.example/blog/metadata"">")
             .WriteLine("<dc:title>" & title & "</dc:title>")
             ' The author is written both as the file-as key and as the displayed creator. Any I:
@@ -1196,11 +1199,11 @@ Partial Public Class frmMain
             ' The date uses local clock time with a fixed +09:00 offset, whatever the machine's
             ' time zone.
             .WriteLine("<dc:date>" & Now.ToString("yyyy-MM-dd") & "T" & Now.ToString("HH:mm:ss") & "+09:00</dc:date>")
-            ' The language code follows the target format: en for Mobipocket and jp for ePub.
+            ' The language code follows the target format: en for Mobipocket and ja for ePub.
             If Ini.bMobi Then
                 .WriteLine("<dc:language>en</dc:language>")
             Else
-                .WriteLine("<dc:language>jp</dc:language>")
+                .WriteLine("<dc:language>ja</dc:language>")
             End If
             .WriteLine("<meta name=""Txt2ePub:series_index"" content=""1""/>")
             .WriteLine("<dc:identifier opf:scheme=""ISBN""></dc:identifier>")
@@ -1260,7 +1263,7 @@ Partial Public Class frmMain
         With sw
             .WriteLine("<?xml version=""1.0"" encoding=""UTF-8""?>")
             .WriteLine("<!DOCTYPE ncx PUBLIC ""-//NISO//DTD ncx 2005-1//EN"" ""http://www.daisy.org/z3986/2005/ncx-2005-1.dtd"">")
-            .WriteLine("<ncx xmlns=""http://www.daisy.org/z3986/2005/ncx/"" version=""2005-1"" xml:lang=""jp"">")
+            .WriteLine("<ncx xmlns=""http://www.daisy.org/z3986/2005/ncx/"" version=""2005-1"" xml:lang=""ja"">")
             .WriteLine("<head>")
             .WriteLine("<meta name=""dtb:uid"" content=""" & guid & """/>")
             .WriteLine("<meta name=""dtb:depth"" content=""1""/>")
@@ -1421,6 +1424,7 @@ ByVal FontFace As String, ByVal FontSize As String) As String
     Private Function CreateIndexXhtmlFile(ByRef Aozora As CAozora, ByVal title As String, ByVal tmpdir As String, ByRef Prog As ProgressBar, ByRef log As StreamWriter) As ArrayList
 
         If title = "" Then title = "unkown"
+        title = System.Security.SecurityElement.Escape(title)
 
         '======================================================================
         '以下挿絵はちゃんとファイル名をチェックして合っているか探すこと

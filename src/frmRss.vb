@@ -36,8 +36,8 @@ Public Class frmRss
     ''' </summary>
     Private bExec As Boolean = False
     ''' <summary>
-    ''' Set by btnCancel and checked by ExecRss before each feed; only btnExec clears it once the
-    ''' run has ended.
+    ''' Set by btnCancel and checked by ExecRss before each feed; btnExec, mnuOpen and mnuSave
+    ''' clear it once their work has ended.
     ''' </summary>
     Private bCancel As Boolean = False
     ''' <summary>
@@ -69,14 +69,17 @@ Public Class frmRss
         ' ShowDialog blocks here until the form closes.
         ShowDlg = Me.ShowDialog(rOwner) = DialogResult.OK
         ' The list is saved whatever the result, so adds, edits and deletes are kept even when the
-        ' dialog is cancelled.
-        Me.SaveRssList(Me.lstRss, g.YenMark(g.GetAppPath) & RSS_INI)
+        ' dialog is cancelled. A list that cannot be written is reported.
+        If Not Me.SaveRssList(Me.lstRss, g.YenMark(g.GetAppPath) & RSS_INI) Then
+            MsgBox(g.YenMark(g.GetAppPath) & RSS_INI & "に書き込みできません。", MsgBoxStyle.Exclamation)
+        End If
 
         '後始末
         g.Ini.bRssFigure = True
         ' WriterFile copies each feed's options into the shared settings, so they are reset here
         ' and do not carry over to later conversions.
         g.Ini.bRssPageBreak = False
+        g.Ini.bRssLink = False
         g.Ini.HtmlActiveStart = ""
         g.Ini.HtmlActiveEnd = ""
     End Function
@@ -112,8 +115,9 @@ Public Class frmRss
         Dim Item As sRssFeed
         Me.RssFeedList.Clear()
         rList.Items.Clear()
+        Dim sr As StreamReader = Nothing
         Try
-            Dim sr As StreamReader = New StreamReader(file)
+            sr = New StreamReader(file)
             While sr.EndOfStream <> True
                 Dim lin As String = Trim(sr.ReadLine())
                 If lin = "" Then Continue While
@@ -143,6 +147,7 @@ Public Class frmRss
             sr.Dispose()
             sr.Close()
         Catch ex As Exception
+            If sr IsNot Nothing Then sr.Close()
             Return False
         End Try
         Return True
@@ -338,6 +343,7 @@ Public Class frmRss
             DialogResult = Windows.Forms.DialogResult.OK    ' 「＝True」を渡す
         End If
         bExec = False
+        bCancel = False
         Me.SetButton(True) ' btnExecを利用可能にする
     End Sub
 
@@ -352,6 +358,7 @@ Public Class frmRss
         Dim pObj As sRssFeed = RssFeedList(lstRss.SelectedIndex)
         WriterFile(pObj, True)
         bExec = False
+        bCancel = False
         Me.SetButton(True) ' btnExecを利用可能にする
     End Sub
 

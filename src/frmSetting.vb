@@ -120,10 +120,12 @@ Public Class frmSetting
                 g.Ini.AuthorPrio = 2
             End If
             ' Splits the selected two-character item into start and end characters, "[]" giving
-            ' "[" and "]". This relies on an item being selected, because every item is exactly
-            ' two characters long.
-            g.Ini.GetAuthorS = Me.cmbGetAuthor.Text.Substring(0, 1)
-            g.Ini.GetAuthorE = Me.cmbGetAuthor.Text.Substring(1, 1)
+            ' "[" and "]". Every item is exactly two characters long; with no item selected the
+            ' previous pair is kept.
+            If Me.cmbGetAuthor.Text.Length = 2 Then
+                g.Ini.GetAuthorS = Me.cmbGetAuthor.Text.Substring(0, 1)
+                g.Ini.GetAuthorE = Me.cmbGetAuthor.Text.Substring(1, 1)
+            End If
             g.Ini.bVolume = Me.chkVolume.Checked
 
             g.Ini.bAdSkip = Me.chkAdSkip.Checked

@@ -3,7 +3,7 @@ Public Class ArcTests
     Private ReadOnly Neko() As String = {"吾輩は猫である", "夏目漱石", "", "　吾輩《わがはい》は猫である。", "［＃挿絵（fig01.png、横64×縦32）入る］", "［＃改ページ］", "　名前はまだ無い。"}
 
     ''' <summary>dirの中のfilesを書庫にする zip/7zは7z、lzhはlha、rarはRAR 4の無圧縮ブロックを組み立てる</summary>
-    Private Function MakeArc(ByVal dir As String, ByVal name As String, ByVal ParamArray files() As String) As String
+    Friend Function MakeArc(ByVal dir As String, ByVal name As String, ByVal ParamArray files() As String) As String
         Dim arc As String = Path.Combine(dir, name)
         Select Case Path.GetExtension(name)
             Case ".rar"
@@ -147,6 +147,15 @@ Public Class ArcTests
         Assert.Contains("<p>夏目漱石</p>", page)
         Assert.Contains("<p>　吾輩は猫である。</p>", page)
         Assert.Contains("<p>　名前はまだ無い。</p>", page)
+        ' & や < を含む名前もXMLとして読め、unique-identifier は識別子の id を指し、言語は ja
+        Dim amp As String = Path.Combine(dir, "amp.epub")
+        f.SaveEPubAndMobi(amp, "猫 & 犬 <上>", "夏目 & 正岡", Nothing, Nothing, False)
+        e = Entries(amp)
+        Dim opf As Xml.Linq.XDocument = Xml.Linq.XDocument.Parse(Text(e, "metadata.opf"))
+        Dim dc As Xml.Linq.XNamespace = "http://purl.org/dc/elements/1.1/"
+        Assert.Equal({"猫 & 犬 <上>", "夏目 & 正岡", "ja"}, {opf.Descendants(dc + "title").Single.Value, opf.Descendants(dc + "creator").Single.Value, opf.Descendants(dc + "language").Single.Value})
+        Assert.Equal(opf.Root.Attribute("unique-identifier").Value, opf.Descendants(dc + "identifier").First.Attribute("id").Value)
+        Assert.Equal("猫 & 犬 <上>", Xml.Linq.XDocument.Parse(Text(e, "content/index_0000.xhtml")).Descendants.First(Function(x) x.Name.LocalName = "title").Value)
     End Sub
 
     <Fact>
@@ -157,7 +166,8 @@ Public Class ArcTests
         Dim f As frmMain = NewMain()
         Assert.True(f.SetInputFile(WriteSJis(Path.Combine(dir, "neko.txt"), "吾輩は猫である", "夏目漱石", "", "　猫が好き［＃「猫が好き」に傍点］。",
             "［＃ここから２字下げ、折り返して３字下げ］", "　折り返す段落。", "［＃ここで字下げ終わり］",
-            "三枚目。［＃挿絵（fig3.png、横64×縦32）入る］", "四枚目。<img src=""fig4.png"">", "［＃挿絵（none.png）入る］"), f.txtText))
+            "三枚目。［＃挿絵（fig3.png、横64×縦32）入る］", "四枚目。<img src=""fig4.png"">", "［＃挿絵（none.png）入る］", "［＃挿絵（bad.png）入る］"), f.txtText))
+        File.WriteAllText(Path.Combine(dir, "bad.png"), "画像でない")
         Dim e As Dictionary(Of String, Byte()) = Save(f, dir)
         Dim pages As New StringBuilder
         For Each k As String In e.Keys.Where(Function(n) n.StartsWith("content/index_"))
@@ -172,6 +182,7 @@ Public Class ArcTests
         Assert.Contains("<p>四枚目。</p>", all)
         Assert.True(e.ContainsKey("content/resources/img0002.jpg"))
         Assert.Contains("<p>none.png</p>", all)
+        Assert.Contains("<p>bad.png</p>", all)
         Assert.Contains("  margin-right: 0em;", Text(e, "content/resources/index_0.css"))
     End Sub
 
@@ -183,15 +194,20 @@ Public Class ArcTests
         WriteSJis(Path.Combine(inDir, "neko.txt"), Neko)
         File.Move(MakeArc(inDir, "neko_ruby_1.zip", "neko.txt"), Path.Combine(inDir, "sub", "neko_ruby_1.zip"))
         MakeArc(inDir, "neko_2.zip", "neko.txt")
-        Dim f As frmMain = NewMain()
+        Dim z As frmAozoraZen = NewZen()
         g.Ini.OutputZenPath = outDir
         g.Ini.bMobi = bMobi
-        Dim z As New frmAozoraZen
-        GetType(frmAozoraZen).GetField("mOwner", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(z, f)
         Using log As New StreamWriter(Path.Combine(outDir, "log.txt"), False, SJis)
             z.ExecAozoraZen(log, inDir, True)
         End Using
         Return outDir
+    End Function
+
+    ''' <summary>メインウィンドウを持ち主にした青空・全(ShowDlgの代わり)</summary>
+    Private Function NewZen() As frmAozoraZen
+        Dim z As New frmAozoraZen
+        GetType(frmAozoraZen).GetField("mOwner", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(z, NewMain())
+        Return z
     End Function
 
     <Fact>
@@ -210,6 +226,24 @@ Public Class ArcTests
         Dim books() As String = Directory.GetFiles(Path.Combine(RunAozoraZen(True), "夏目漱石"))
         Assert.Equal("[夏目漱石] 吾輩は猫である.mobi", Path.GetFileName(books.Single))
         Assert.Equal("BOOKMOBI", Encoding.ASCII.GetString(File.ReadAllBytes(books(0)), 60, 8))
+    End Sub
+
+    <Fact>
+    Public Sub AozoraZenRunEndsAtAFolderItCannotRead()
+        Dim outDir As String = NewDir()
+        Dim f As frmMain = NewMain()
+        g.Ini.OutputZenPath = outDir
+        g.Ini.InputZenPath = Path.Combine(outDir, "none")
+        Dim z As New frmAozoraZen
+        AddHandler z.Shown, Sub()
+                                Using t As Windows.Forms.Timer = CloseMessageBoxes()
+                                    z.btnExec.PerformClick()
+                                End Using
+                            End Sub
+        Assert.False(z.ShowDlg(f))
+        Assert.True(z.btnInput.Enabled)
+        Using log As New FileStream(Path.Combine(outDir, "log.txt"), FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+        End Using
     End Sub
 
     <Fact>

@@ -42,6 +42,17 @@ Public Class ReadingTests
     End Sub
 
     <Fact>
+    Public Sub MeCabWithoutItsSettingsFileGivesNoReading()
+        Dim f As frmMain = NewMain()
+        Environment.SetEnvironmentVariable("MECABRC", Path.Combine(NewDir(), "none"))
+        Try
+            Assert.Equal("", f.Yomi("猫", f.txtTitle, frmMain.eParse.MeCab, False))
+        Finally
+            Environment.SetEnvironmentVariable("MECABRC", Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub CardGivesNamesReadingsAndOldKana()
         Dim file As String = Book("旧字旧仮名", "吾輩は猫である", "夏目漱石")
         Dim f As frmMain = Open(file, -1)

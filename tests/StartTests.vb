@@ -43,7 +43,7 @@ Public Class StartTests
     <Fact>
     Public Sub SettingsDialogShowsAndSavesOnOK()
         Dim f As frmMain = NewMain()
-        g.Ini.Parse = 1 : g.Ini.FileLimit = 40000 : g.Ini.AuthorPrio = 2
+        g.Ini.Parse = 1 : g.Ini.FileLimit = 40000 : g.Ini.AuthorPrio = 2 : g.Ini.GetAuthorS = "<"
         Dim dlg As New frmSetting
         AddHandler dlg.Shown, Sub()
                                   Assert.Equal("40000", dlg.txtFileLimit.Text)
@@ -57,6 +57,8 @@ Public Class StartTests
         Assert.Equal(777, g.Ini.FileLimit)
         Assert.Equal(1, g.Ini.RubyMode)
         Assert.Equal(2, g.Ini.AuthorPrio)
+        ' 著者タグの組が一覧に無ければ空のまま、元の組を残す
+        Assert.Equal("<]", g.Ini.GetAuthorS & g.Ini.GetAuthorE)
     End Sub
 
     <Fact>

@@ -17,6 +17,18 @@ Public Module TestUtil
         Return file
     End Function
 
+    ''' <summary>開いたメッセージボックスを閉じ続けるタイマー(MonoのMessageBoxFormもOpenFormsに入る)</summary>
+    Public Function CloseMessageBoxes() As Windows.Forms.Timer
+        Dim t As New Windows.Forms.Timer With {.Interval = 200}
+        AddHandler t.Tick, Sub()
+                               For Each frm As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToArray
+                                   If frm.GetType.Name = "MessageBoxForm" Then frm.Close()
+                               Next
+                           End Sub
+        t.Start()
+        Return t
+    End Function
+
     ''' <summary>既定の設定と、プログラムのフォルダの外字表・アクセント表を読んだメインウィンドウ</summary>
     Public Function NewMain() As frmMain
         g.Ini = New CIni

@@ -131,7 +131,13 @@ Public Class WebTests
                                   dlg.btnAppend.PerformClick()
                                   dlg.lstRss.SelectedIndex = 1
                                   dlg.txtUrl.Text = "" : dlg.txtTitle.Text = "見本 夕刊" : dlg.txtUrl.Text = FEED
+                                  dlg.chkRssLink.Checked = True
                                   dlg.btnUpdate.PerformClick()
+                                  ' 一冊の保存を取り消しても、後の変換は全部のフィードを回す
+                                  dlg.BeginInvoke(Sub() dlg.btnCancel.PerformClick())
+                                  Using t As Windows.Forms.Timer = CloseMessageBoxes()
+                                      dlg.mnuSave.PerformClick()
+                                  End Using
                                   dlg.ExecRss()
                                   dlg.Close()
                               End Sub
@@ -143,8 +149,10 @@ Public Class WebTests
         Assert.StartsWith(Q("'見本 夕刊','" & FEED & "'"), saved(1))
         Assert.Equal({"見本ニュース, 朝刊", FEED, "True", "False", "False", "", ""}, g.SplitEX(saved(0), ","c).Take(7).ToArray)
         For Each name As String In {"[RSS] 見本ニュース, 朝刊.ePub", "[RSS] 見本 夕刊.ePub"}
-            Assert.Contains("一つ目の記事です。", EPubText(Path.Combine(g.Ini.OutputRssPath, name)))
+            Assert.Contains("二つ目の記事です。", EPubText(Path.Combine(g.Ini.OutputRssPath, name)))
         Next
+        ' フィードごとのリンク先を読む設定は閉じると戻る
+        Assert.False(g.Ini.bRssLink)
         f.Close()
     End Sub
 
@@ -189,10 +197,16 @@ Public Class WebTests
         f.Close()
     End Sub
 
-    <Fact>
-    Public Sub AozoraDownloaderGoesOnAfterAFailedDownload()
+    ''' <summary>見本のサイトの写し</summary>
+    Private Function SiteCopy() As String
         Dim site As String = NewDir()
         FileIO.FileSystem.CopyDirectory(Path.Combine(g.GetAppPath(), "..", "..", "..", "..", "stubs", "web", "site"), site)
+        Return site
+    End Function
+
+    <Fact>
+    Public Sub AozoraDownloaderGoesOnAfterAFailedDownload()
+        Dim site As String = SiteCopy()
         IO.File.Delete(Path.Combine(site, "www.aozora.gr.jp", "cards", "000001", "files", "2_ruby_2.zip"))
         Using stand As New WebStand(site)
             Dim f As frmMain = StartMain(port:=stand.Port)
@@ -243,8 +257,12 @@ Public Class WebTests
 
         card.GetAozoraList(Reader("<tr><td>作品名：</td><td><font size=""+2"">猫　の　話</font></td></tr>", "<tr><td>作品名読み：</td><td>ねこのはなし</td></tr>",
              "<h1>図書カード：No.42</h1>", "<tr><td>作家名：</td><td><a href=""p.html"">某</a></td></tr>", "<tr><td>作品名：</td><td>二つめ</td></tr>",
-             "<tr><td>仮名遣い種別：</td><td>旧字旧仮名</td></tr>", "<tr><td>初版発行日：</td><td>1年</td></tr>", "<tr><td>初版発行日：</td><td>2年</td></tr>"))
-        Assert.Equal({"猫 の 話", "ねこのはなし", "42", "某", "旧字旧仮名", "2年"}, {card.Title, card.TitleReading, card.Num, card.Author, card.Kana, card.CreationDate})
+             "<tr><td>仮名遣い種別：</td><td>旧字旧仮名</td></tr>", "<tr><td>初版発行日：</td><td>1年</td></tr>", "<tr><td>初版発行日：</td><td>2年</td></tr>",
+             "<tr><td>底本：</td><td>本一</td></tr>"))
+        Assert.Equal({"猫 の 話", "ねこのはなし", "42", "某", "旧字旧仮名", "2年", "本一"}, {card.Title, card.TitleReading, card.Num, card.Author, card.Kana, card.CreationDate, card.Book})
+        ' 次のカードは前のカードの底本・初版発行日を引き継がない
+        card.GetAozoraList(Reader("<tr><td>作品名：</td><td>犬の話</td></tr>", "<tr><td>底本：</td><td>本二</td></tr>"))
+        Assert.Equal({"本二", ""}, {card.Book, card.CreationDate})
 
         Dim rows As ArrayList = card.GetWhatsNewList(Reader("<table>", "<tr><td><a href=""nav.html"">ナビ</a></td></tr>", "</table>", "<table>",
             "<tr>", "<td>公開日</td>", "<td>作品名／副題</td>", "<td>著者名</td>", "</tr>",
@@ -271,6 +289,32 @@ Public Class WebTests
         Assert.True(f.SetInputFile(FEED, f.txtText))
         Assert.Contains("PR: 広告の記事", f.txtText.Text)
         f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub FeedMarkersTakeTheDateAndAnLzhAddressIsRead()
+        Dim site As String = SiteCopy()
+        Dim news As String = Path.Combine(site, "www.example.com", "news")
+        ' 記事一のページは日付の段落から本文、広告の説明は空のCDATA
+        Dim day As String = DateTime.Parse("Mon, 01 Jan 2024 09:00:00 +0900").ToString("yy-MM-dd")
+        IO.File.WriteAllText(Path.Combine(news, "1.html"), "<html><head><meta http-equiv=""Content-Type"" content=""text/html; charset=UTF-8""></head><body><p>前書き</p><p>" & day & "</p><p>日付の後の本文です。</p><p>終わり。</p></body></html>")
+        Dim rss As String = Path.Combine(site, "www.example.com", "rss.xml")
+        IO.File.WriteAllText(rss, IO.File.ReadAllText(rss).Replace("<description>広告です。</description>", "<description><![CDATA[]]></description>"))
+        WriteSJis(Path.Combine(news, "neko.txt"), "吾輩は猫である", "夏目漱石", "", "　名前はまだ無い。")
+        Call New ArcTests().MakeArc(news, "neko.lzh", "neko.txt")
+        Using stand As New WebStand(site)
+            Dim f As frmMain = StartMain(port:=stand.Port)
+            g.Ini.bRssLink = True : g.Ini.HtmlActiveStart = "%d0"
+            Assert.True(f.SetInputFile(FEED, f.txtText))
+            Assert.Contains("日付の後の本文です。", f.txtText.Text)
+            Assert.DoesNotContain("前書き", f.txtText.Text)
+            Assert.Contains("二つ目の記事です。", f.txtText.Text)
+            Using t As Windows.Forms.Timer = CloseMessageBoxes()
+                Assert.True(f.SetInputFile("http://www.example.com/news/neko.lzh", f.txtText))
+            End Using
+            Assert.Contains("名前はまだ無い。", f.txtText.Text)
+            f.Close()
+        End Using
     End Sub
 
     <Fact>
