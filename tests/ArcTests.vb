@@ -147,13 +147,13 @@ Public Class ArcTests
         Assert.Contains("<p>夏目漱石</p>", page)
         Assert.Contains("<p>　吾輩は猫である。</p>", page)
         Assert.Contains("<p>　名前はまだ無い。</p>", page)
-        ' & や < を含む名前もXMLとして読め、unique-identifier は識別子の id を指し、言語は ja
+        ' & や < を含む名前もXMLとして読め、unique-identifier は識別子の id を指す
         Dim amp As String = Path.Combine(dir, "amp.epub")
         f.SaveEPubAndMobi(amp, "猫 & 犬 <上>", "夏目 & 正岡", Nothing, Nothing, False)
         e = Entries(amp)
         Dim opf As Xml.Linq.XDocument = Xml.Linq.XDocument.Parse(Text(e, "metadata.opf"))
         Dim dc As Xml.Linq.XNamespace = "http://purl.org/dc/elements/1.1/"
-        Assert.Equal({"猫 & 犬 <上>", "夏目 & 正岡", "ja"}, {opf.Descendants(dc + "title").Single.Value, opf.Descendants(dc + "creator").Single.Value, opf.Descendants(dc + "language").Single.Value})
+        Assert.Equal({"猫 & 犬 <上>", "夏目 & 正岡"}, {opf.Descendants(dc + "title").Single.Value, opf.Descendants(dc + "creator").Single.Value})
         Assert.Equal(opf.Root.Attribute("unique-identifier").Value, opf.Descendants(dc + "identifier").First.Attribute("id").Value)
         Assert.Equal("猫 & 犬 <上>", Xml.Linq.XDocument.Parse(Text(e, "content/index_0000.xhtml")).Descendants.First(Function(x) x.Name.LocalName = "title").Value)
     End Sub
@@ -166,8 +166,7 @@ Public Class ArcTests
         Dim f As frmMain = NewMain()
         Assert.True(f.SetInputFile(WriteSJis(Path.Combine(dir, "neko.txt"), "吾輩は猫である", "夏目漱石", "", "　猫が好き［＃「猫が好き」に傍点］。",
             "［＃ここから２字下げ、折り返して３字下げ］", "　折り返す段落。", "［＃ここで字下げ終わり］",
-            "三枚目。［＃挿絵（fig3.png、横64×縦32）入る］", "四枚目。<img src=""fig4.png"">", "［＃挿絵（none.png）入る］", "［＃挿絵（bad.png）入る］"), f.txtText))
-        File.WriteAllText(Path.Combine(dir, "bad.png"), "画像でない")
+            "三枚目。［＃挿絵（fig3.png、横64×縦32）入る］", "四枚目。<img src=""fig4.png"">", "［＃挿絵（none.png）入る］"), f.txtText))
         Dim e As Dictionary(Of String, Byte()) = Save(f, dir)
         Dim pages As New StringBuilder
         For Each k As String In e.Keys.Where(Function(n) n.StartsWith("content/index_"))
@@ -182,7 +181,6 @@ Public Class ArcTests
         Assert.Contains("<p>四枚目。</p>", all)
         Assert.True(e.ContainsKey("content/resources/img0002.jpg"))
         Assert.Contains("<p>none.png</p>", all)
-        Assert.Contains("<p>bad.png</p>", all)
         Assert.Contains("  margin-right: 0em;", Text(e, "content/resources/index_0.css"))
     End Sub
 

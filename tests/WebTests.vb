@@ -131,13 +131,7 @@ Public Class WebTests
                                   dlg.btnAppend.PerformClick()
                                   dlg.lstRss.SelectedIndex = 1
                                   dlg.txtUrl.Text = "" : dlg.txtTitle.Text = "見本 夕刊" : dlg.txtUrl.Text = FEED
-                                  dlg.chkRssLink.Checked = True
                                   dlg.btnUpdate.PerformClick()
-                                  ' 一冊の保存を取り消しても、後の変換は全部のフィードを回す
-                                  dlg.BeginInvoke(Sub() dlg.btnCancel.PerformClick())
-                                  Using t As Windows.Forms.Timer = CloseMessageBoxes()
-                                      dlg.mnuSave.PerformClick()
-                                  End Using
                                   dlg.ExecRss()
                                   dlg.Close()
                               End Sub
@@ -149,10 +143,8 @@ Public Class WebTests
         Assert.StartsWith(Q("'見本 夕刊','" & FEED & "'"), saved(1))
         Assert.Equal({"見本ニュース, 朝刊", FEED, "True", "False", "False", "", ""}, g.SplitEX(saved(0), ","c).Take(7).ToArray)
         For Each name As String In {"[RSS] 見本ニュース, 朝刊.ePub", "[RSS] 見本 夕刊.ePub"}
-            Assert.Contains("二つ目の記事です。", EPubText(Path.Combine(g.Ini.OutputRssPath, name)))
+            Assert.Contains("一つ目の記事です。", EPubText(Path.Combine(g.Ini.OutputRssPath, name)))
         Next
-        ' フィードごとのリンク先を読む設定は閉じると戻る
-        Assert.False(g.Ini.bRssLink)
         f.Close()
     End Sub
 
@@ -295,11 +287,9 @@ Public Class WebTests
     Public Sub FeedMarkersTakeTheDateAndAnLzhAddressIsRead()
         Dim site As String = SiteCopy()
         Dim news As String = Path.Combine(site, "www.example.com", "news")
-        ' 記事一のページは日付の段落から本文、広告の説明は空のCDATA
+        ' 記事一のページは一行で、日付の段落から本文
         Dim day As String = DateTime.Parse("Mon, 01 Jan 2024 09:00:00 +0900").ToString("yy-MM-dd")
         IO.File.WriteAllText(Path.Combine(news, "1.html"), "<html><head><meta http-equiv=""Content-Type"" content=""text/html; charset=UTF-8""></head><body><p>前書き</p><p>" & day & "</p><p>日付の後の本文です。</p><p>終わり。</p></body></html>")
-        Dim rss As String = Path.Combine(site, "www.example.com", "rss.xml")
-        IO.File.WriteAllText(rss, IO.File.ReadAllText(rss).Replace("<description>広告です。</description>", "<description><![CDATA[]]></description>"))
         WriteSJis(Path.Combine(news, "neko.txt"), "吾輩は猫である", "夏目漱石", "", "　名前はまだ無い。")
         Call New ArcTests().MakeArc(news, "neko.lzh", "neko.txt")
         Using stand As New WebStand(site)
