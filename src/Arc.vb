@@ -525,9 +525,9 @@ ByVal lpdwWriteSize As UInt32 _
             Case eArcMode.Zip
                 Return Unzip.UnZip(hwnd, szCmdLine, szOutput, dwSize)
             Case eArcMode.SevenZip
-                Return SevenZip.SevenZip_Renamed(hwnd, szCmdLine, szOutput, dwSize)
+                Return SevenZip.SevenZip(hwnd, szCmdLine, szOutput, dwSize)
             Case eArcMode.Rar
-                Return Unrar.Unrar_Renamed(hwnd, szCmdLine, szOutput, dwSize)
+                Return Unrar.Unrar(hwnd, szCmdLine, szOutput, dwSize)
         End Select
     End Function
 #End Region
@@ -552,9 +552,9 @@ ByVal lpdwWriteSize As UInt32 _
             Case eArcMode.Zip
                 Return ZipJ.Zip(hwnd, szCmdLine, szOutput, dwSize)
             Case eArcMode.SevenZip
-                Return SevenZip.SevenZip_Renamed(hwnd, szCmdLine, szOutput, dwSize)
+                Return SevenZip.SevenZip(hwnd, szCmdLine, szOutput, dwSize)
             Case eArcMode.Rar
-                Return Unrar.Unrar_Renamed(hwnd, szCmdLine, szOutput, dwSize)
+                Return Unrar.Unrar(hwnd, szCmdLine, szOutput, dwSize)
         End Select
     End Function
 
@@ -575,12 +575,11 @@ ByVal lpdwWriteSize As UInt32 _
             Case eArcMode.Lha
                 Return Unlha.Unlha(hwnd, szCmdLine, szOutput, dwSize)
             Case eArcMode.Zip
-                Dim arg As String = szCmdLine
-                Return ZipE.ZpArchive(hwnd, arg, Nothing)
+                Return ZipE.ZpArchive(hwnd, szCmdLine, Nothing)
             Case eArcMode.SevenZip
-                Return SevenZip.SevenZip_Renamed(hwnd, szCmdLine, szOutput, dwSize)
+                Return SevenZip.SevenZip(hwnd, szCmdLine, szOutput, dwSize)
             Case eArcMode.Rar
-                Return Unrar.Unrar_Renamed(hwnd, szCmdLine, szOutput, dwSize)
+                Return Unrar.Unrar(hwnd, szCmdLine, szOutput, dwSize)
         End Select
     End Function
 

@@ -31,12 +31,8 @@ Public Class SevenZip
     Public Shared Function SevenZipFindNext(ByVal harc As Integer, ByRef lpSubInfo As Arc.INDIVIDUALINFO) As UShort
     End Function
 
-    ''' <summary>
-    ''' EntryPoint maps this member to the export named SevenZip, so callers use the
-    ''' SevenZip_Renamed name.
-    ''' </summary>
-    <System.Runtime.InteropServices.DllImport("7-ZIP32.DLL", EntryPoint:="SevenZip", CharSet:=System.Runtime.InteropServices.CharSet.Ansi)> _
-    Public Shared Function SevenZip_Renamed(ByVal hwnd As IntPtr, ByVal szCmdLine As String, ByVal szOutput As System.Text.StringBuilder, ByVal dwSize As Integer) As Integer
+    <System.Runtime.InteropServices.DllImport("7-ZIP32.DLL", CharSet:=System.Runtime.InteropServices.CharSet.Ansi)> _
+    Public Shared Function SevenZip(ByVal hwnd As IntPtr, ByVal szCmdLine As String, ByVal szOutput As System.Text.StringBuilder, ByVal dwSize As Integer) As Integer
     End Function
 
     ''' <summary>

@@ -32,12 +32,8 @@ Public Class Unrar
     Public Shared Function UnrarFindNext(ByVal harc As Integer, ByRef lpSubInfo As Arc.INDIVIDUALINFO) As UShort
     End Function
 
-    ''' <summary>
-    ''' EntryPoint binds this member to the export named Unrar while the member itself keeps a
-    ''' different name.
-    ''' </summary>
-    <System.Runtime.InteropServices.DllImport("UNRAR32.DLL", EntryPoint:="Unrar", CharSet:=System.Runtime.InteropServices.CharSet.Ansi)> _
-    Public Shared Function Unrar_Renamed(ByVal hwnd As IntPtr, ByVal szCmdLine As String, ByVal szOutput As System.Text.StringBuilder, ByVal dwSize As Integer) As Integer
+    <System.Runtime.InteropServices.DllImport("UNRAR32.DLL", CharSet:=System.Runtime.InteropServices.CharSet.Ansi)> _
+    Public Shared Function Unrar(ByVal hwnd As IntPtr, ByVal szCmdLine As String, ByVal szOutput As System.Text.StringBuilder, ByVal dwSize As Integer) As Integer
     End Function
 
     ''' <summary>
