@@ -330,7 +330,7 @@ Public Class CAozora
         Public Sub SetRubi()
             Dim iStart As Integer = Pos - 1
             If iStart < 0 Then Exit Sub
-            Dim dotRoot As cALine = Nothing
+            Dim barLine As cALine = Nothing
             Dim iMin As Integer = 0
             ' Siblings are scanned in Pos order, and the scan stops at this node. An earlier 《…》
             ' sibling clears any bar seen before it, so each "｜" serves only the next reading, and
@@ -340,12 +340,12 @@ Public Class CAozora
                 If a.Pos > Me.Pos Then Exit For
                 If a.AChars.Count > 0 Then
                     If a.AChars(0).s = "｜" Then
-                        dotRoot = a
+                        barLine = a
                     ElseIf a.AChars(0).s = "《" Then
                         If a.Pos = Me.Pos Then
                             Exit For
                         Else
-                            dotRoot = Nothing
+                            barLine = Nothing
                             iMin = a.Pos
                         End If
                     End If
@@ -355,7 +355,7 @@ Public Class CAozora
             ' Automatic base. In "私は漢字《かんじ》", iStart is 3 (字, Kanji). The previous cell 漢 is also
             ' Kanji, so i becomes 2. は is Kana, so the scan stops. The base is 漢字. None-class
             ' cells such as "ー" never stop the scan. The scan ends at iMin at the latest.
-            If dotRoot Is Nothing Then
+            If barLine Is Nothing Then
                 Dim m As cAChar.eCharMode = CType(Me.Parent.AChars(i), cAChar).IsCharMode()
                 Do While i > iMin
                     Dim m2 As cAChar.eCharMode = CType(Me.Parent.AChars(i - 1), cAChar).IsCharMode()
@@ -369,8 +369,8 @@ Public Class CAozora
             Else
                 ' The base starts at the bar's Pos, which is the first character after "｜". The
                 ' bar node is disabled so it is not printed.
-                i = dotRoot.Pos
-                dotRoot.Enabled = False
+                i = barLine.Pos
+                barLine.Enabled = False
             End If
             ' The node's own text still has its 《》 brackets. The overload strips them.
             SetRubi(i, iStart, Me.Text)
@@ -871,8 +871,7 @@ Public Class CAozora
         ''' Converts a written number with GetNum, then applies the integer overload.
         ''' </summary>
         Public Sub SetTextSize(ByVal iPos As Integer, ByVal iLen As Integer, ByVal txt As String)
-            Dim i As Integer = cALine.GetNum(txt)
-            SetTextSize(iPos, iLen, i)
+            SetTextSize(iPos, iLen, cALine.GetNum(txt))
         End Sub
 
         ''' <summary>
@@ -1144,22 +1143,22 @@ Public Class CAozora
 
                 ' Children are emitted just after cell Pos-1, which is where they stood in the
                 ' source. A child with Pos 0 never matches here.
-                For Each dotLine As cALine In Me.Children
-                    If Not dotLine.Enabled Or dotLine.Picture <> "" Then Continue For
-                    If Not dotLine.Pos = i + 1 Then Continue For
+                For Each child As cALine In Me.Children
+                    If Not child.Enabled Or child.Picture <> "" Then Continue For
+                    If Not child.Pos = i + 1 Then Continue For
                     ' An enabled child without ChangeText is written recursively, without a
                     ' newline, inside full-width parentheses. This is how unhandled annotations
                     ' and non-img HTML tags reach the output.
-                    If dotLine.ChangeText = "" Then
+                    If child.ChangeText = "" Then
                         ret.Append("（")
-                        dotLine.WriteLine(ret, False)
+                        child.WriteLine(ret, False)
                         ret.Append("）")
                         Continue For
                     End If
                     ' Kanbun marks and okurigana are written at half size.
-                    If dotLine.bSmallText Then ret.Append("<span style=""font-size: 50%"">")
-                    ret.Append(dotLine.ChangeText)
-                    If dotLine.bSmallText Then ret.Append("</span>")
+                    If child.bSmallText Then ret.Append("<span style=""font-size: 50%"">")
+                    ret.Append(child.ChangeText)
+                    If child.bSmallText Then ret.Append("</span>")
                 Next
             Next
 
@@ -1578,11 +1577,11 @@ Public Class CAozora
                 Me.ErrMsg = "有効なRSSフィードを抽出できませんでした。"
                 Return False
             Case frmMain.eFileMode.HTML
-                Dim cnt As ArrayList = Me.ReadHtml(rOwner, file, url, rProgressBar, txtBox)
+                Dim lstLines As ArrayList = Me.ReadHtml(rOwner, file, url, rProgressBar, txtBox)
                 ' ReadHtml always returns at least its initial empty line, so only a count above 1
                 ' means text was captured.
-                If cnt.Count > 1 Then
-                    For Each a As Object In cnt
+                If lstLines.Count > 1 Then
+                    For Each a As Object In lstLines
                         Me.Lines.Add(a)
                     Next
                     Me.Title = HtmlTitle
@@ -1642,8 +1641,8 @@ Public Class CAozora
     Public Function ReadXml(ByRef rOwner As frmMain, ByVal xmlFile As String, ByRef rProgressBar As ProgressBar, ByRef txtBox As TextBox) As Boolean
         bCancel = False
 
-        Dim cnt As ArrayList = Xml2List(xmlFile)
-        If cnt.Count = 0 Then Return False
+        Dim lstItems As ArrayList = Xml2List(xmlFile)
+        If lstItems.Count = 0 Then Return False
 
         Me.Author = Me.RssTitle
         Me.Title = Me.RssTitle & " " & Me.RssPubDate
@@ -1653,11 +1652,11 @@ Public Class CAozora
 
         ' The progress bar counts items here, not bytes.
         rProgressBar.Value = 0
-        rProgressBar.Maximum = cnt.Count
+        rProgressBar.Maximum = lstItems.Count
         rProgressBar.Visible = True
 
         Dim curItem As cALine
-        For Each obj As sRssItem In cnt
+        For Each obj As sRssItem In lstItems
             Application.DoEvents()
             If bCancel Then Exit For
 
@@ -1834,11 +1833,11 @@ Public Class CAozora
                                                     curItem = Me.AppendRssLine(Me, Nothing, "", 0, Me.RssIndent)
                                                     curItem.bPageBreak = False
                                                     Me.Lines.Add(curItem)
-                                                    Dim cKuNoJi As cALine = New cALine(Me, curItem)
-                                                    curItem.Children.Add(cKuNoJi)
-                                                    cKuNoJi.Pos = 0
-                                                    cKuNoJi.Figure = cf
-                                                    cKuNoJi.Picture = memo
+                                                    Dim figChild As cALine = New cALine(Me, curItem)
+                                                    curItem.Children.Add(figChild)
+                                                    figChild.Pos = 0
+                                                    figChild.Figure = cf
+                                                    figChild.Picture = memo
                                                     If txtBox IsNot Nothing Then
                                                         txtBox.AppendText(":適用")
                                                     End If
@@ -2087,11 +2086,11 @@ Public Class CAozora
                                             figItem.bPageBreak = False
                                             figItem.AddChar("")
                                             lstLines.Add(figItem)
-                                            Dim cKuNoJi As cALine = New cALine(Me, figItem)
-                                            figItem.Children.Add(cKuNoJi)
-                                            cKuNoJi.Pos = 0
-                                            cKuNoJi.Figure = cf
-                                            cKuNoJi.Picture = memo
+                                            Dim figChild As cALine = New cALine(Me, figItem)
+                                            figItem.Children.Add(figChild)
+                                            figChild.Pos = 0
+                                            figChild.Figure = cf
+                                            figChild.Picture = memo
                                             If txtBox IsNot Nothing Then
                                                 txtBox.AppendText("<<適用>>")
                                             End If
@@ -2202,7 +2201,7 @@ exit_do:
         Me.RssTitle = ""
         Me.RssPubDate = ""
 
-        Dim ALineList As New ArrayList
+        Dim lstItems As New ArrayList
         Dim instream As New IO.FileStream(xmlFile, IO.FileMode.Open, IO.FileAccess.Read)
         Dim buff(instream.Length - 1) As Byte
         instream.Read(buff, 0, CInt(instream.Length))
@@ -2236,7 +2235,7 @@ exit_do:
         obj.Description = ""
         obj.PubDate = ""
 
-        ALineList.Clear()
+        lstItems.Clear()
         Dim tag As String = ""
         Dim txt2 As String = ""
         Dim bAct = False
@@ -2329,7 +2328,7 @@ exit_do:
                             ElseIf LCase(tag).Contains("</item") Then
                                 ' At </item the entry is added if it has a title and a date, even
                                 ' without a description.
-                                If Not obj.Title = "" And Not obj.PubDate = "" Then ALineList.Add(obj)
+                                If Not obj.Title = "" And Not obj.PubDate = "" Then lstItems.Add(obj)
                                 obj.Title = ""
                                 obj.PubDate = ""
                                 obj.Description = ""
@@ -2339,7 +2338,7 @@ exit_do:
                             ' once and cleared. An item closing later is then empty and is not
                             ' added twice.
                             If Not obj.Title = "" And Not obj.PubDate = "" And Not obj.Description = "" Then
-                                ALineList.Add(obj)
+                                lstItems.Add(obj)
                                 obj.Title = ""
                                 obj.PubDate = ""
                                 obj.Description = ""
@@ -2371,7 +2370,7 @@ exit_do:
             Next
         Loop
 
-        Return ALineList
+        Return lstItems
     End Function
 
     ''' <summary>
@@ -2630,8 +2629,7 @@ exit_do:
 
             ' The literal 0 is passed ByRef as a temporary, so each line is parsed from its first
             ' character.
-            Dim cRoot As cALine = Me.ReadTextBuilder(Me, Nothing, s, 0)
-            Me.Lines.Add(cRoot)
+            Me.Lines.Add(Me.ReadTextBuilder(Me, Nothing, s, 0))
         Loop
         rProgressBar.Value = 0
         Return True
