@@ -108,7 +108,7 @@ Public Class CImageConv
         Dim TempRGB As RGB(,)
         Dim pTemp(Width - 1, Height - 1) As RGB
         'Group By Single Color 
-        Dim x1dblColor(Width + 1, Height + 1) As RGB
+        Dim pPadded(Width + 1, Height + 1) As RGB
         Dim y1 As Integer
         Dim x1 As Integer
         Dim pIndex As Integer
@@ -127,27 +127,27 @@ Public Class CImageConv
         For y1 = 0 To Height - 1
             'ROW Fisrt
             For x1 = 0 To Width - 1
-                x1dblColor(x1 + 1, y1 + 1) = pTemp(x1, y1)
+                pPadded(x1 + 1, y1 + 1) = pTemp(x1, y1)
             Next
         Next
         ' Copies the first and last real rows into the top and bottom padding rows. Because x1
         ' runs over the padded width, the corner cells are filled too. This must run after the
         ' interior copy.
         For x1 = 0 To Width + 1
-            x1dblColor(x1, 0) = x1dblColor(x1, 1)
-            x1dblColor(x1, Height + 1) = x1dblColor(x1, Height)
+            pPadded(x1, 0) = pPadded(x1, 1)
+            pPadded(x1, Height + 1) = pPadded(x1, Height)
         Next
         ' Copies the edge columns into the left and right padding columns, for padded rows 1
         ' through Height, which hold the real rows.
         For y1 = 1 To Height
             'ROW Fisrt
-            x1dblColor(0, y1) = x1dblColor(1, y1)
-            x1dblColor(Width + 1, y1) = x1dblColor(Width, y1)
+            pPadded(0, y1) = pPadded(1, y1)
+            pPadded(Width + 1, y1) = pPadded(Width, y1)
         Next
 
-        ' Returns a new unpadded Width x Height grid, so reading pTemp and writing the output
+        ' Returns a new unpadded Width x Height grid, so reading pPadded and writing the output
         ' never overlap.
-        TempRGB = makeConvolution(x1dblColor, Width, Height)
+        TempRGB = makeConvolution(pPadded, Width, Height)
 
 
         For y1 = 0 To Height - 1
@@ -295,7 +295,7 @@ Public Class CImageConv
         Dim tempRotate As Bitmap
         Dim rWidth As Integer = img.Width
         Dim rHeight As Integer = img.Height
-        Dim Scale As Matrix
+        Dim RotateMatrix As Matrix
         Dim p As PointF
 
         tempRotate = New Bitmap(rWidth, rHeight, PixelFormat.Format32bppRgb)
@@ -305,20 +305,20 @@ Public Class CImageConv
         g.Clear(Color.White)
         ' The current transform is saved here and restored before the Graphics object is disposed.
         oldTransform = g.Transform
-        Scale = New Matrix()
+        RotateMatrix = New Matrix()
         g.ResetTransform()
 
         p = New PointF(CSng(rWidth / 2), CSng(rHeight / 2))
-        Scale.RotateAt(CSng(-rAngle), p, MatrixOrder.Append)
+        RotateMatrix.RotateAt(CSng(-rAngle), p, MatrixOrder.Append)
 
-        g.Transform = Scale
+        g.Transform = RotateMatrix
         g.InterpolationMode = Inter
         ' Draws the whole source through the rotation matrix, using the interpolation mode chosen
         ' by the caller.
         g.DrawImage(img, New Rectangle(0, 0, rWidth, rHeight), New Rectangle(0, 0, rWidth, rHeight), GraphicsUnit.Pixel)
         g.InterpolationMode = InterpolationMode.Default
 
-        Scale.Dispose()
+        RotateMatrix.Dispose()
 
         g.Transform = oldTransform
 
@@ -342,7 +342,7 @@ Public Class CImageConv
         ' level brightens more of the cell.
         Dim aBit(,) As Integer = {{0, 0, 0, 0}, {0, 0, 1, 0}, {0, 0, 1, 1}, {1, 0, 1, 1}, {1, 1, 1, 1}}
         Dim pTempData As BitmapData
-        Dim BitmapStride, Stride As Integer
+        Dim BitWide, Stride As Integer
         Dim DestStride As Integer
         Dim TempLen As Integer
         Dim SrcBuff(), TempBuff() As Byte
@@ -364,7 +364,7 @@ Public Class CImageConv
         FromAddr = pTempData.Scan0
         Stride = pTempData.Stride
 
-        BitmapStride = CInt(pTempData.Stride / pTempData.Width)
+        BitWide = CInt(pTempData.Stride / pTempData.Width)
 
         TempLen = pTempData.Height * pTempData.Stride
         ' ReDim with TempLen as the upper bound gives TempLen + 1 elements, and only the first
@@ -374,7 +374,7 @@ Public Class CImageConv
         tempImage.UnlockBits(pTempData)
 
         If bSharp Then
-            Sharp(SrcBuff, Stride, BitmapStride, tempImage.Width, tempImage.Height)
+            Sharp(SrcBuff, Stride, BitWide, tempImage.Width, tempImage.Height)
         End If
 
         ' GDI+ has no 2-bit or 3-bit indexed pixel format, so depths 2 and 3 use a 4bpp bitmap and
@@ -451,7 +451,7 @@ Public Class CImageConv
         Dim iGray As Byte
         For j = 0 To iTempImage.Height - 1
             For i = 0 To iTempImage.Width - 1
-                BitmapNo = Stride * j + i * BitmapStride
+                BitmapNo = Stride * j + i * BitWide
                 If GrayMode = 3 Then
                     iGray = RGB2Gray(SrcBuff(BitmapNo + 2), SrcBuff(BitmapNo + 1), SrcBuff(BitmapNo))
                 Else
@@ -509,7 +509,7 @@ Public Class CImageConv
         Dim pTempData As BitmapData
         Dim FromAddr As IntPtr
         Dim Stride As Integer
-        Dim BitmapStride As Integer
+        Dim BitWide As Integer
         Dim TempLen As Integer
         Dim SrcBuff(), TempBuff() As Byte
         Dim TempNo As Integer
@@ -521,7 +521,7 @@ Public Class CImageConv
         pTempData = tempImage.LockBits(New Rectangle(0, 0, ImageWidth, ImageHeight), ImageLockMode.ReadOnly, PixelFormat.Format24bppRgb)
         FromAddr = pTempData.Scan0
         Stride = pTempData.Stride
-        BitmapStride = CInt(Stride / pTempData.Width)
+        BitWide = CInt(Stride / pTempData.Width)
 
         TempLen = pTempData.Height * Stride
         ReDim SrcBuff(TempLen - 1)
@@ -529,34 +529,33 @@ Public Class CImageConv
         tempImage.UnlockBits(pTempData)
 
         If bSharp Then
-            Sharp(SrcBuff, Stride, BitmapStride, tempImage.Width, tempImage.Height)
+            Sharp(SrcBuff, Stride, BitWide, tempImage.Width, tempImage.Height)
         End If
 
 
         If Depth = 24 Then
-            If Gamma <> 1 Then SetGamma(SrcBuff, ImageWidth, ImageHeight, Stride, BitmapStride, Gamma)
+            If Gamma <> 1 Then SetGamma(SrcBuff, ImageWidth, ImageHeight, Stride, BitWide, Gamma)
             Return SrcBuff
         Else
             ' Depth 3 is promoted to 4, so it is packed as nibbles and GetDither then quantises it
             ' to 16 levels.
             If Depth = 3 Then Depth = 4
-            Dim iBitWide, iLineByte, iStride As Integer
+            Dim iBitWide, iLineByte, iBuffLen As Integer
             Dim aIndex As Integer
 
             ' Each row takes Width * Depth bits, rounded up to whole bytes. Example: width 10 at
             ' depth 2 is 20 bits, which is 2 whole bytes plus one more, so 3 bytes per row.
             iBitWide = ImageWidth * Depth
-            iLineByte = CInt(iBitWide \ 8)
+            iLineByte = iBitWide \ 8
             If ((iBitWide) Mod 8) > 0 Then
                 iLineByte += 1
             End If
-            ' iStride holds the total buffer length, not a single row width.
-            iStride = iLineByte * ImageHeight
+            iBuffLen = iLineByte * ImageHeight
 
-            ReDim TempBuff(iStride - 1)
+            ReDim TempBuff(iBuffLen - 1)
             For j = 0 To ImageHeight - 1
                 For i = 0 To ImageWidth - 1
-                    BitmapNo = Stride * j + i * BitmapStride
+                    BitmapNo = Stride * j + i * BitWide
                     aIndex = i * Depth
                     ' aIndex is the bit offset of the pixel within its row, and SepNo is the byte
                     ' that holds it.
@@ -638,7 +637,6 @@ Public Class CImageConv
 
         Dim Qparam As EncoderParameter
         Dim ClBitParam As EncoderParameter
-        Dim targentInfo As ImageCodecInfo
         Dim ImgParam As EncoderParameters = New EncoderParameters(2)
         Dim tempImg As Bitmap = ConvImage(img, Depth, Dither, GrayMode, Ganme, bSharp)
 
@@ -647,8 +645,7 @@ Public Class CImageConv
 
         Qparam = New EncoderParameter(Encoder.Quality, CLng(Quality))
         ImgParam.Param(1) = Qparam
-        targentInfo = GetEncoderInfo(GetMimeType(mime))
-        tempImg.Save(fn, targentInfo, ImgParam)
+        tempImg.Save(fn, GetEncoderInfo(GetMimeType(mime)), ImgParam)
 
         tempImg.Dispose()
         Qparam.Dispose()
@@ -665,7 +662,6 @@ Public Class CImageConv
     Public Shared Function GetSaveImageBuff(ByRef img As Bitmap, ByVal mime As CImageConv.eMime, ByVal Quality As Integer, ByVal Depth As Integer, ByVal Dither As eディザ, ByVal GrayMode As Integer, ByVal Ganme As Single, ByVal bSharp As Boolean) As Byte()
         Dim Qparam As EncoderParameter
         Dim ClBitParam As EncoderParameter
-        Dim targentInfo As ImageCodecInfo
         Dim fn As IO.MemoryStream = New IO.MemoryStream
         Dim ImgParam As EncoderParameters = New EncoderParameters(2)
 
@@ -676,8 +672,7 @@ Public Class CImageConv
 
         Qparam = New EncoderParameter(Encoder.Quality, CLng(Quality))
         ImgParam.Param(1) = Qparam
-        targentInfo = GetEncoderInfo(GetMimeType(mime))
-        tempImg.Save(fn, targentInfo, ImgParam)
+        tempImg.Save(fn, GetEncoderInfo(GetMimeType(mime)), ImgParam)
 
         tempImg.Dispose()
         Qparam.Dispose()
@@ -730,10 +725,7 @@ Public Class CImageConv
     ''' </summary>
     Public Shared Function GetEncoderInfo(ByVal mineType As String) As ImageCodecInfo
 
-        Dim encoders As ImageCodecInfo()
-
-        encoders = ImageCodecInfo.GetImageEncoders()
-        For Each enc As ImageCodecInfo In encoders
+        For Each enc As ImageCodecInfo In ImageCodecInfo.GetImageEncoders()
             If enc.MimeType = mineType Then
                 Return enc
             End If
@@ -829,7 +821,7 @@ Public Class CImageConv
 
         Dim i, j As Integer
         Dim w, h As Integer
-        Dim BitmapStride, Stride As Integer
+        Dim BitWide, Stride As Integer
         Dim TempLen As Integer
         Dim SrcBuff() As Byte
         Dim pTempData As BitmapData
@@ -845,7 +837,7 @@ Public Class CImageConv
         FromAddr = pTempData.Scan0
         Stride = pTempData.Stride
 
-        BitmapStride = CInt(pTempData.Stride / pTempData.Width)
+        BitWide = CInt(pTempData.Stride / pTempData.Width)
 
         TempLen = h * pTempData.Stride
         ReDim SrcBuff(TempLen - 1)
@@ -856,7 +848,7 @@ Public Class CImageConv
             BitmapNo = Stride * j + ch
             For i = 0 To w - 1
                 nHist(SrcBuff(BitmapNo)) += 1
-                BitmapNo += BitmapStride
+                BitmapNo += BitWide
             Next i
         Next j
 
@@ -905,7 +897,7 @@ Public Class CImageConv
         Dim nMin, nHalf, nMax As Integer
         Dim dUp, dDw As Double
         Dim w, h As Integer
-        Dim BitmapStride, Stride As Integer
+        Dim BitWide, Stride As Integer
         Dim TempLen As Integer
         Dim SrcBuff() As Byte
         Dim pTempData As BitmapData
@@ -937,7 +929,7 @@ Public Class CImageConv
         FromAddr = pTempData.Scan0
         Stride = pTempData.Stride
 
-        BitmapStride = CInt(Stride / pTempData.Width)
+        BitWide = CInt(Stride / pTempData.Width)
 
         TempLen = h * Stride
         ReDim SrcBuff(TempLen - 1)
@@ -961,10 +953,10 @@ Public Class CImageConv
         For j = 0 To h - 1
             BitmapNo = Stride * j
             For i = 0 To w - 1
-                For BitNext = 0 To BitmapStride - 1
+                For BitNext = 0 To BitWide - 1
                     SrcBuff(BitmapNo + BitNext) = nTemp(SrcBuff(BitmapNo + BitNext))
                 Next BitNext
-                BitmapNo += BitmapStride
+                BitmapNo += BitWide
             Next i
         Next j
 
@@ -1614,10 +1606,10 @@ Public Class CImageConv
         ' so a = 1 and b = 2.
         For i = 0 To N - 1
             For j = 0 To 2 * M
-                S(j) = S(j) + D(0, i) ^ CDbl(j)
+                S(j) = S(j) + D(0, i) ^ j
             Next j
             For j = 0 To M
-                U(j) = U(j) + D(0, i) ^ CDbl(j) * D(1, i)
+                U(j) = U(j) + D(0, i) ^ j * D(1, i)
             Next j
         Next i
         For i = 0 To M
