@@ -132,7 +132,7 @@ Public Class CAozoraCard
             st.Dispose()
             fs.Dispose()
         Catch ex As Exception
-            ErrMsg = ex.Message.ToString
+            ErrMsg = ex.Message
             If fs IsNot Nothing Then fs.Close()
             If res IsNot Nothing Then res.Close()
             Return False
@@ -231,7 +231,6 @@ Public Class CAozoraCard
                 req.Proxy = proxy
             End If
             Dim res As HttpWebResponse = req.GetResponse()
-            Dim txt As String = ""
             Dim st As Stream = res.GetResponseStream
             Dim sr As New StreamReader(st, System.Text.Encoding.GetEncoding("euc-jp"))
             arr = GetAozoraList(sr)
@@ -386,7 +385,6 @@ Public Class CAozoraCard
                 req.Proxy = proxy
             End If
             Dim res As HttpWebResponse = req.GetResponse()
-            Dim txt As String = ""
             Dim st As Stream = res.GetResponseStream
             Dim sr As New StreamReader(st, System.Text.Encoding.GetEncoding("euc-jp"))
             arr = GetWhatsNewList(sr)
@@ -780,7 +778,7 @@ Public Class CAozoraCard
             Next
             Return arr
         Catch ex As Exception
-            MsgBox("Amazonへの接続に失敗しました。" & vbCrLf & ex.Message.ToString, MsgBoxStyle.Exclamation)
+            MsgBox("Amazonへの接続に失敗しました。" & vbCrLf & ex.Message, MsgBoxStyle.Exclamation)
             Return Nothing
         End Try
     End Function
@@ -865,11 +863,9 @@ Public Class CAozoraCard
         Dim Title As String = ""
         Dim tmpTitleFlg As Boolean = False
         Dim tag As String = ""
-        Dim strSrc As String
         Dim sTag As sImgAlt
         For Each t As String In html
-            strSrc = t
-            Select Case strSrc
+            Select Case t
                 Case "<"
                     htmlFlg = True
                     tag &= "<"
@@ -921,9 +917,9 @@ Public Class CAozoraCard
                     tag = ""
                 Case Else
                     If htmlFlg Then
-                        tag &= strSrc
+                        tag &= t
                     ElseIf TitleFlg Then
-                        Title &= strSrc
+                        Title &= t
                     End If
             End Select
         Next
@@ -1045,7 +1041,7 @@ Public Class CAozoraCard
     End Function
     Public Shared Function GetHrefUrl(ByVal txt As String) As String
         Dim pos As Integer
-        Dim i As Char
+        Dim c As Char
         Dim s As String = ""
         Dim flg As Boolean = False
 
@@ -1056,8 +1052,8 @@ Public Class CAozoraCard
         pos = InStr(txt, "href=")
         If pos = 0 Then Return ""
         For lp As Integer = pos + 4 To txt.Length - 1
-            i = CChar(txt.Substring(lp, 1))
-            Select Case CStr(i)
+            c = CChar(txt.Substring(lp, 1))
+            Select Case CStr(c)
                 Case """"         '"
                     flg = Not (flg)
                 Case " "
@@ -1070,7 +1066,7 @@ Public Class CAozoraCard
                     If flg Then Continue For
                     Exit For
                 Case Else
-                    s &= i
+                    s &= c
             End Select
         Next
         Return s
@@ -1093,22 +1089,22 @@ Public Class CAozoraCard
         txt = txt.Replace("<br>", vbCrLf)
         txt = txt.Replace("<BR>", vbCrLf)
         For lp As Integer = start To txt.Length - 1
-            Dim i As Char = CChar(txt.Substring(lp, 1))
-            Select Case CStr(i)
+            Dim c As Char = CChar(txt.Substring(lp, 1))
+            Select Case CStr(c)
                 Case """"      '"
                     bt = Not bt
                     If mt = False Then
-                        s &= i
+                        s &= c
                     End If
                 Case Else
                     If bt Then
-                    ElseIf i = "<"c Then
+                    ElseIf c = "<"c Then
                         mt = True
-                    ElseIf i = ">"c Then
+                    ElseIf c = ">"c Then
                         mt = False
                     Else
                         If mt = False Then
-                            s &= i
+                            s &= c
                         End If
                     End If
             End Select

@@ -33,16 +33,17 @@ Public Class CTextConv
     End Function
 
     ''' <summary>
-    ''' Kanji2Hira calls this twice. The first call passes a zero buffer and length to learn the
-    ''' needed size in bytes. The second passes a buffer of that size to receive a CANDIDATELIST
-    ''' header followed by the candidate strings.
+    ''' Kanji2Hira calls this twice, or once when the size is 0. The first call passes a zero buffer
+    ''' and length to learn the needed size in bytes. The second passes a buffer of that size to
+    ''' receive a CANDIDATELIST header followed by the candidate strings.
     ''' </summary>
     <DllImport(Imm32)> Public Shared Function ImmGetConversionList( _
                                ByVal hKL As IntPtr, ByVal hIMC As IntPtr, ByVal lpSrc As String, _
                                ByVal lpDst As IntPtr, ByVal dwBufLen As Integer, ByVal uFlag As Integer) As Integer
     End Function
     ''' <summary>
-    ''' Pairs with ImmGetContext; Kanji2Hira calls it only after the candidate buffer has been read.
+    ''' Pairs with ImmGetContext; Kanji2Hira calls it after the candidate buffer has been read, or at
+    ''' once when the size query gives 0.
     ''' </summary>
     <DllImport(Imm32)> Public Shared Function ImmReleaseContext(ByVal hWnd As IntPtr, ByVal hIMC As IntPtr) As Boolean
     End Function
@@ -712,14 +713,12 @@ Public Class CTextConv
 
         Dim iChk As Integer = 0
         Dim bZen As Boolean
-        Dim bSta As Boolean
         Dim sTmp As String
 
         If AText = "" Then
             Return ssFrom
         End If
         bZen = False
-        bSta = False
         For Each sTmp In AText
             ' A new element is opened whenever the negative-code test differs from the previous
             ' character. ReDim Preserve leaves the new element Nothing, and the &= on the next
