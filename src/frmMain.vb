@@ -68,7 +68,7 @@ Partial Public Class frmMain
     Public m_FileMode As eFileMode = eFileMode.Text
     ''' <summary>
     ''' Entry chosen inside the archive, its uncompressed size, and whether it was taken without
-    ''' asking. A later call with bDiaglogTruw True rereads the same entry from these.
+    ''' asking. A later call with bReuseSelArc True rereads the same entry from these.
     ''' GetTitleAndAuthor uses the entry name when the archive held several texts.
     ''' </summary>
     Dim m_SelArcFileName As String
@@ -363,11 +363,11 @@ Partial Public Class frmMain
     ''' then dispatches by kind. Addresses and plain text go straight to the long overload. Archives
     ''' first check the extractor library, list their text entries and settle on one entry, asking
     ''' the user when there are several. On success the preview is rebuilt by ViewAozora. With
-    ''' bDiaglogTruw True, listing is skipped and the entry remembered from the previous read is
+    ''' bReuseSelArc True, listing is skipped and the entry remembered from the previous read is
     ''' reused; with bInputValue False, Ini.InputPath is left alone.
     ''' </summary>
     Public Function SetInputFile(ByVal file As String, ByVal txtBox As TextBox, _
-        Optional ByVal bDiaglogTruw As Boolean = False, _
+        Optional ByVal bReuseSelArc As Boolean = False, _
         Optional ByVal bInputValue As Boolean = True) As Boolean
         bBusy = True
         If bInputValue Then
@@ -424,9 +424,9 @@ Partial Public Class frmMain
                 Dim bSingle As Boolean = True
                 Dim selArcFile As String = ""
                 Dim selArcOriginalSize As UInt32 = 0
-                ' bDiaglogTruw False means a fresh open, where the archive listing decides which
+                ' bReuseSelArc False means a fresh open, where the archive listing decides which
                 ' entry is read.
-                If bDiaglogTruw = False Then
+                If bReuseSelArc = False Then
 
                     'アーカイブに含まれる最初のファイルを解凍する
                     Dim AozoraFiles As ArrayList = GetArcAozoraFile(tmpMode, file)
@@ -871,14 +871,12 @@ Partial Public Class frmMain
         Dim arr As New ArrayList
         Dim obj As Object
         obj = GetArchiveList(arcMode, Handle, arcFile)
-        Dim str As String
         If obj.GetType.ToString <> "System.String" Then
-            Dim LhaFile As INDIVIDUALINFO
-            For Each LhaFile In CType(obj, ArrayList)
-                str = LCase(Path.GetExtension(LhaFile.szFileName))
-                Select Case str
+            Dim ArcEntry As INDIVIDUALINFO
+            For Each ArcEntry In CType(obj, ArrayList)
+                Select Case LCase(Path.GetExtension(ArcEntry.szFileName))
                     Case ".txt", ".text"
-                        arr.Add(LhaFile)
+                        arr.Add(ArcEntry)
                 End Select
             Next
         End If
@@ -1084,8 +1082,8 @@ Partial Public Class frmMain
         'mimetypeファイルを作る
         Call CreateMimeTypeFile(tmpdir)
 
-        'metadata.optファイルを作る
-        Call CreateMetaDataOptFile(IndexList, guid, title, author, tmpdir)
+        'metadata.opfファイルを作る
+        Call CreateMetaDataOpfFile(IndexList, guid, title, author, tmpdir)
 
         'toc.ncxファイルを作る
         Call CreateTocNcxFile(IndexList, guid, tmpdir)
@@ -1152,8 +1150,7 @@ Partial Public Class frmMain
         Dim mimetypeFile As String = tmpdir & "mimetype"
         Dim sw As StreamWriter
         Try
-            Dim u As Encoding = New UTF8Encoding()
-            sw = New StreamWriter(mimetypeFile, False, u)
+            sw = New StreamWriter(mimetypeFile, False, New UTF8Encoding())
         Catch ex As Exception
             Return ""
         End Try
@@ -1169,9 +1166,9 @@ Partial Public Class frmMain
     ''' image, id3 page and id4 stylesheet, and the spine refers to id1 and id3. An empty title or
     ''' author becomes a placeholder.
     ''' </summary>
-    Private Function CreateMetaDataOptFile(ByRef IndexList As ArrayList, ByVal guid As String, ByVal title As String, ByVal auther As String, ByVal tmpdir As String) As String
+    Private Function CreateMetaDataOpfFile(ByRef IndexList As ArrayList, ByVal guid As String, ByVal title As String, ByVal auther As String, ByVal tmpdir As String) As String
         '======================================================================
-        'metadata.optファイルを作る
+        'metadata.opfファイルを作る
         '======================================================================
         If title = "" Then title = "unkown"
         If auther = "" Then auther = "unkown"
@@ -1181,8 +1178,7 @@ Partial Public Class frmMain
         Dim metadataFile As String = tmpdir & "metadata.opf"
         Dim sw As StreamWriter
         Try
-            Dim u As Encoding = New UTF8Encoding()
-            sw = New StreamWriter(metadataFile, False, u)
+            sw = New StreamWriter(metadataFile, False, New UTF8Encoding())
         Catch ex As Exception
             Return ""
         End Try
@@ -1255,8 +1251,7 @@ Partial Public Class frmMain
         Dim tocNcxFile As String = tmpdir & "toc.ncx"
         Dim sw As StreamWriter
         Try
-            Dim u As Encoding = New UTF8Encoding()
-            sw = New StreamWriter(tocNcxFile, False, u)
+            sw = New StreamWriter(tocNcxFile, False, New UTF8Encoding())
         Catch ex As Exception
             Return ""
         End Try
@@ -1295,7 +1290,7 @@ Partial Public Class frmMain
 
     ''' <summary>
     ''' Writes META-INF/container.xml, pointing readers to metadata.opf at the root of the tree,
-    ''' which is where CreateMetaDataOptFile puts it.
+    ''' which is where CreateMetaDataOpfFile puts it.
     ''' </summary>
     Private Function CreateContainerFile(ByVal tmpdir As String) As String
         '======================================================================
@@ -1304,8 +1299,7 @@ Partial Public Class frmMain
         Dim containerFile As String = tmpdir & "container.xml"
         Dim sw As StreamWriter
         Try
-            Dim u As Encoding = New UTF8Encoding()
-            sw = New StreamWriter(containerFile, False, u)
+            sw = New StreamWriter(containerFile, False, New UTF8Encoding())
         Catch ex As Exception
             Return ""
         End Try
@@ -1345,8 +1339,7 @@ ByVal FontFace As String, ByVal FontSize As String) As String
         Dim cssFile As String = tmpdir & "index_0.css"
         Dim sw As StreamWriter
         Try
-            Dim u As Encoding = New UTF8Encoding()
-            sw = New StreamWriter(cssFile, False, u)
+            sw = New StreamWriter(cssFile, False, New UTF8Encoding())
         Catch ex As Exception
             Return ""
         End Try
@@ -1495,7 +1488,7 @@ ByVal FontFace As String, ByVal FontSize As String) As String
             For Each hLine In Line.Children
                 If hLine.Picture <> "" Then
                     Dim fig As Bitmap = Nothing
-                    Dim File As String = hLine.Picture
+                    Dim PictureFile As String = hLine.Picture
                     Dim arcFile As String = ""
                     Dim arcSize As Int64 = 0
                     ' An illustration without an embedded image is searched for in the input
@@ -1505,20 +1498,20 @@ ByVal FontFace As String, ByVal FontSize As String) As String
                     If hLine.Figure Is Nothing Then
                         If m_FileMode <> eFileMode.Text Then
                             Dim obj As Object = GetArchiveList(Aozora.FileMode, 0, m_InputFile)
-                            Dim LhaFile As INDIVIDUALINFO
+                            Dim ArcEntry As INDIVIDUALINFO
                             If obj.GetType.ToString <> "System.String" Then
-                                For Each LhaFile In CType(obj, ArrayList)
-                                    Dim filename As String = LhaFile.szFileName
+                                For Each ArcEntry In CType(obj, ArrayList)
+                                    Dim filename As String = ArcEntry.szFileName
                                     filename = filename.Replace("/", "\")
-                                    If LCase(Path.GetFileName(filename)) = LCase(Path.GetFileName(File)) Then
-                                        arcFile = LhaFile.szFileName
-                                        arcSize = LhaFile.dwOriginalSize
+                                    If LCase(Path.GetFileName(filename)) = LCase(Path.GetFileName(PictureFile)) Then
+                                        arcFile = ArcEntry.szFileName
+                                        arcSize = ArcEntry.dwOriginalSize
                                         Exit For
                                     End If
                                 Next
                             End If
                         Else
-                            arcFile = File
+                            arcFile = PictureFile
                         End If
                         fig = CAozora.GetFigure(Me, Aozora.FileMode, m_InputFile, arcFile, arcSize, Ini.bZipKakko)
                     Else
@@ -1529,45 +1522,45 @@ ByVal FontFace As String, ByVal FontSize As String) As String
                     ' A missing image leaves its file name as a plain paragraph and is reported to
                     ' the log, when one is given, and to the console.
                     If fig Is Nothing Then
-                        w.WriteLine("<p>" & File & "</p>")
-                        If Not log Is Nothing Then log.WriteLine(vbTab & "挿絵不明=" & File)
-                        Console.WriteLine("　挿絵不明=" & File)
+                        w.WriteLine("<p>" & PictureFile & "</p>")
+                        If Not log Is Nothing Then log.WriteLine(vbTab & "挿絵不明=" & PictureFile)
+                        Console.WriteLine("　挿絵不明=" & PictureFile)
                     Else
-                        Console.WriteLine("　挿絵=" & File)
+                        Console.WriteLine("　挿絵=" & PictureFile)
                         bFigure = True
                         cnt += 1
                         Dim imageFn As String = tmpdir & "resources\img" & cnt.ToString("0000") & ".jpg"
-                        Dim bDotSrc As New Rectangle(0, 0, fig.Width, fig.Height)
-                        Dim bDotDst As New Rectangle(0, 0, fig.Width, fig.Height)
+                        Dim rectSrc As New Rectangle(0, 0, fig.Width, fig.Height)
+                        Dim rectDst As New Rectangle(0, 0, fig.Width, fig.Height)
                         ' Ini.BoundSize scales only the comparison. An image is shrunk when it
                         ' exceeds LimitWidth × BoundSize/100, and then to exactly LimitWidth, with
                         ' the height scaled by the same factor. So 1200×900 with LimitWidth 600
                         ' and BoundSize 100 becomes 600×450, and the height check then runs on the
                         ' reduced size.
-                        Dim dou As Double = Ini.BoundSize / 100.0  'フォームで100％にしているので、無視する…
+                        Dim boundRate As Double = Ini.BoundSize / 100.0  'フォームで100％にしているので、無視する…
                         '幅が広すぎる場合
-                        If bDotDst.Width > (Ini.LimitWidth * dou) Then
-                            Dim f As Single = CSng(Ini.LimitWidth / bDotDst.Width)
-                            bDotDst.Width = Ini.LimitWidth
-                            bDotDst.Height = CInt(bDotDst.Height * f)
+                        If rectDst.Width > (Ini.LimitWidth * boundRate) Then
+                            Dim f As Single = CSng(Ini.LimitWidth / rectDst.Width)
+                            rectDst.Width = Ini.LimitWidth
+                            rectDst.Height = CInt(rectDst.Height * f)
                         End If
                         '高さが高すぎる場合
-                        If bDotDst.Height > (Ini.LimitHeight * dou) Then
-                            Dim f As Single = CSng(Ini.LimitHeight / bDotDst.Height)
-                            bDotDst.Height = Ini.LimitHeight
-                            bDotDst.Width = CInt(bDotDst.Width * f)
+                        If rectDst.Height > (Ini.LimitHeight * boundRate) Then
+                            Dim f As Single = CSng(Ini.LimitHeight / rectDst.Height)
+                            rectDst.Height = Ini.LimitHeight
+                            rectDst.Width = CInt(rectDst.Width * f)
                         End If
 
                         ' Drawn onto a 24-bit RGB bitmap at the reduced size. The source bitmap is
                         ' disposed and fig then points at the copy, whose size goes into the img
                         ' tag.
-                        Dim dst As New Bitmap(bDotDst.Width, bDotDst.Height, Imaging.PixelFormat.Format24bppRgb)
+                        Dim dst As New Bitmap(rectDst.Width, rectDst.Height, Imaging.PixelFormat.Format24bppRgb)
                         ' Grを作成
-                        Dim g As Graphics = Graphics.FromImage(dst)
+                        Dim gr As Graphics = Graphics.FromImage(dst)
                         ' 画像を縮小して描画
-                        g.DrawImage(fig, bDotDst, bDotSrc, GraphicsUnit.Pixel)
+                        gr.DrawImage(fig, rectDst, rectSrc, GraphicsUnit.Pixel)
                         ' リソースを解放
-                        g.Dispose()
+                        gr.Dispose()
                         fig.Dispose()
                         fig = dst
 
@@ -1675,17 +1668,16 @@ ByVal FontFace As String, ByVal FontSize As String) As String
     Private Function ExecMobigen(ByVal MobiFile As String, ByVal src As String) As Boolean
         Dim strCurDir As String = Environment.CurrentDirectory
         Environment.CurrentDirectory = src
-        Dim strArg As String = "metadata.opf -c1 -unicode"
-        Dim MobiGen As New System.Diagnostics.ProcessStartInfo
-        MobiGen.FileName = YenMark(GetAppPath()) & frmMain.MOBIGEN
-        MobiGen.Arguments = strArg
-        MobiGen.WindowStyle = ProcessWindowStyle.Minimized
+        Dim startInfo As New System.Diagnostics.ProcessStartInfo
+        startInfo.FileName = YenMark(GetAppPath()) & MOBIGEN
+        startInfo.Arguments = "metadata.opf -c1 -unicode"
+        startInfo.WindowStyle = ProcessWindowStyle.Minimized
         If bBatch Then
-            MobiGen.UseShellExecute = False
-            MobiGen.RedirectStandardOutput = False
+            startInfo.UseShellExecute = False
+            startInfo.RedirectStandardOutput = False
         End If
         Dim p As Process
-        p = System.Diagnostics.Process.Start(MobiGen)
+        p = System.Diagnostics.Process.Start(startInfo)
         p.WaitForExit()
         Environment.CurrentDirectory = strCurDir
 
