@@ -220,7 +220,7 @@ Structure ZIPnames
         ' a 1200-byte array. This is the size handed to the library and the size of the array
         ' returned.
         Dim buff(len - 1) As Byte
-        Dim arc As String = ""
+        Dim szCmdLine As String = ""
         ' Rar and 7-Zip go through a temporary folder on disk. Lha and Zip extract straight into
         ' the buffer in the Else branch.
         If rArcMode = eArcMode.Rar Or rArcMode = eArcMode.SevenZip Then
@@ -243,25 +243,25 @@ Structure ZIPnames
             ' extraction.
             If Dir(tmp & outFile, FileAttribute.Normal) <> "" Then Kill(tmp & outFile) 'あったら消す
             If rArcMode = eArcMode.Lha Then
-                arc = "x -n """ & ArchiveFile & """ """ _
+                szCmdLine = "x -n """ & ArchiveFile & """ """ _
                     & tmp & """ """ & outFile & """"
             ElseIf rArcMode = eArcMode.Zip Then
-                arc = "-x --i """ & ArchiveFile & """ """ _
+                szCmdLine = "-x --i """ & ArchiveFile & """ """ _
                     & tmp & """ """ & outFile & """"
             ElseIf rArcMode = eArcMode.SevenZip Then
                 ' 7-Zip command: x, then the archive, the output folder and the entry name, each
                 ' in double quotes so that spaces in paths survive.
-                arc = "x -hide """ & ArchiveFile & """ """ _
+                szCmdLine = "x -hide """ & ArchiveFile & """ """ _
                     & tmp & """ """ & outFile & """"
             ElseIf rArcMode = eArcMode.Rar Then
                 ' Rar command with the same quoted archive, folder and entry arguments as the
                 ' 7-Zip case.
-                arc = "-x -q """ & ArchiveFile & """ """ _
+                szCmdLine = "-x -q """ & ArchiveFile & """ """ _
                     & tmp & """ """ & outFile & """"
             End If
             ' Runs the command through the library. No output text is requested, so szOutput is
             ' Nothing and its size is 0.
-            Dim rv As Integer = Melt(rArcMode, hWnd, arc, Nothing, 0)
+            Dim rv As Integer = Melt(rArcMode, hWnd, szCmdLine, Nothing, 0)
             ' A return of 0 means success. Any other code returns Nothing without reading
             ' anything.
             If rv = 0 Then
@@ -291,9 +291,9 @@ Structure ZIPnames
                     ' Lha command: -n, then the quoted archive and the entry. A folder and file
                     ' name are joined with "/". For example, path "text" and file "a.txt" give
                     ' "text/a.txt".
-                    arc = "-n """ & ArchiveFile & """ """ & file & """"
+                    szCmdLine = "-n """ & ArchiveFile & """ """ & file & """"
                 Else
-                    arc = "-n """ & ArchiveFile & """ """ _
+                    szCmdLine = "-n """ & ArchiveFile & """ """ _
                     & path & "/" & file & """"
                 End If
 
@@ -312,9 +312,9 @@ Structure ZIPnames
                 If path = "" Then
                     ' Zip command: --i, then the quoted archive and entry, joined with "/" just as
                     ' in the Lha case.
-                    arc = "--i """ & ArchiveFile & """ """ & file & """"
+                    szCmdLine = "--i """ & ArchiveFile & """ """ & file & """"
                 Else
-                    arc = "--i """ & ArchiveFile & """ """ _
+                    szCmdLine = "--i """ & ArchiveFile & """ """ _
                     & path & "/" & file & """"
                 End If
             End If
@@ -322,7 +322,7 @@ Structure ZIPnames
             ' element together with buff.Length. It can write the whole entry into the array
             ' without a copy. A return of 0 yields the filled buffer; any other code yields
             ' Nothing.
-            Dim rv As Integer = ExtractMem(rArcMode, hWnd, arc, buff(0), buff.Length, 0, 0, 0)
+            Dim rv As Integer = ExtractMem(rArcMode, hWnd, szCmdLine, buff(0), buff.Length, 0, 0, 0)
             If rv = 0 Then
                 'つつがなく解答出来た場合
                 Return buff
@@ -408,7 +408,7 @@ Structure ZIPnames
     End Function
 
     ''' <summary>
-    ''' ファイルの読み込み
+    ''' 書庫内の次のファイルを検索する
     ''' </summary>
     ''' <param name="ArcMode">書庫形式指定</param>
     ''' <param name="harc">書庫ハンドル</param>
@@ -586,9 +586,10 @@ ByVal lpdwWriteSize As UInt32 _
 #End Region
 
     ''' <summary>
-    ''' ファイル名（パス）の短い形式を返す
+    ''' targetがbaseDirのフォルダの下にあるかを返す
     ''' </summary>
-    ''' <param name="path"></param>
+    ''' <param name="baseDir"></param>
+    ''' <param name="target"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Shared Function IsUnderFolder(ByVal baseDir As String, ByVal target As String) As Boolean
@@ -615,10 +616,8 @@ ByVal lpdwWriteSize As UInt32 _
     ''' and raises an exception; GetArchiveMem catches it and keeps the long path.
     ''' </summary>
     Public Shared Function GetShortPath(ByVal path As String) As String
-        Dim result As Integer
         Dim sb As New StringBuilder(1023)
-        result = GetShortPathName(path, sb, sb.Capacity)
-        If result = 0 Then
+        If GetShortPathName(path, sb, sb.Capacity) = 0 Then
             Throw New Exception("短いファイル名の取得に失敗しました。")
         Else
             Return sb.ToString

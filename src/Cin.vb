@@ -100,7 +100,7 @@ Public Class CIni
     '読み上げ
     Public bAutoRoma As Boolean = False '自動ローマ字変換
     Public bInitial As Boolean = True   'タグ位置の頭文字を用いるモード
-    Public Parse As Integer = 3 '文節ふりがな法
+    Public Parse As Integer = frmMain.eParse.YahooApi '文節ふりがな法
     Public bWakati As Boolean = True    '分かち書き
     Public YahooApiUrl As String = "http://jlp.yahooapis.jp/MAService/V1/parse" 'Yahooの使用url
     '文字列を板に流す

@@ -41,8 +41,7 @@ Partial Public Class frmMain
     ''' Reading engine chosen by Ini.Parse. Yomi and Roma switch on it to pick the kana or romaji
     ''' conversion applied to titles and author names.
     ''' </summary>
-    Public Enum _
-    eParse
+    Public Enum eParse
         MSIME
         MeCab
         MeCab_MSIME
