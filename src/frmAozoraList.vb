@@ -61,9 +61,9 @@ Public Class frmAozoraList
     ''' Must run before the dialog is shown. lstTitle is laid exactly over tabAuthor, and the
     ''' new-arrival list is filled before ViewCat appends category tabs after it.
     ''' </summary>
-    Public Sub Init(ByRef rOwner As frmMain, ByVal rList As CAozoraCard)
+    Public Sub Init(ByRef rOwner As frmMain, ByVal rCard As CAozoraCard)
         objmMain = rOwner
-        AozoraCard = rList
+        AozoraCard = rCard
         lstTitle.Location = tabAuthor.Location
         lstTitle.Size = tabAuthor.Size
         lstTitle.Visible = False
@@ -215,7 +215,7 @@ Public Class frmAozoraList
                     End If
                     Cursor.Current = Cursors.WaitCursor
                     ' Fetches the work's card page; its links are searched below.
-                    Dim Ret As ArrayList = AozoraCard.GetAozoraList(CAozoraCard.GetNoneLinkUrl(linkAuthor) & link)
+                    Dim CardLinks As ArrayList = AozoraCard.GetAozoraList(CAozoraCard.GetNoneLinkUrl(linkAuthor) & link)
                     Cursor.Current = Cursors.Default
 
                     ' Preference is a ruby zip, then a txt zip, then any .txt, first match in each
@@ -223,14 +223,14 @@ Public Class frmAozoraList
                     ' second.
                     Dim str As String = ""
                     Dim Data As CAozoraCard.sList
-                    For Each Data In Ret
+                    For Each Data In CardLinks
                         If (LCase(Data.link).Contains("_ruby") And LCase(Data.link).Contains(".zip")) Then
                             str = Data.link
                             Exit For
                         End If
                     Next
                     If str = "" Then
-                        For Each Data In Ret
+                        For Each Data In CardLinks
                             If (LCase(Data.link).Contains("_txt") And LCase(Data.link).Contains(".zip")) Then
                                 str = Data.link
                                 Exit For
@@ -238,7 +238,7 @@ Public Class frmAozoraList
                         Next
                     End If
                     If str = "" Then
-                        For Each Data In Ret
+                        For Each Data In CardLinks
                             If LCase(Data.link).Contains(".txt") Then
                                 str = Data.link
                                 Exit For
@@ -253,13 +253,13 @@ Public Class frmAozoraList
 
                     Dim item As New sAozoraData
                     Dim File As String
-                    Dim title, Num As String
+                    Dim title, kanaAndNum As String
                     ' Trim drops the trailing space when SubTitle is empty. File becomes "[Author]
                     ' Title SubTitle (Kana、作品ID：Num)".
                     title = Trim(AozoraCard.Title & " " & AozoraCard.SubTitle)
-                    Num = AozoraCard.Kana & "、作品ID：" & AozoraCard.Num
+                    kanaAndNum = AozoraCard.Kana & "、作品ID：" & AozoraCard.Num
 
-                    File = "[" + AozoraCard.Author + "] " + title + " (" + Num + ")"
+                    File = "[" + AozoraCard.Author + "] " + title + " (" + kanaAndNum + ")"
                     ' Kept so a relative RubyZip can be resolved at conversion time.
                     item.CurUrl = AozoraCard.curUrl
                     item.RubyZip = str
@@ -333,7 +333,7 @@ NetxFile:
     ''' folder named after the author.
     ''' </summary>
     Private Sub btnExec_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExec.Click
-        Dim i As Integer, Author As String, Title As String, File As String, sFile As String, InputFile As String, Dir As String
+        Dim i As Integer, Author As String, Title As String, File As String, sZipUrl As String, InputFile As String, Dir As String
         Cursor.Current = Cursors.WaitCursor
 
         ' The chosen format is saved to settings before the loop and decides every file's
@@ -342,13 +342,13 @@ NetxFile:
         For i = 0 To SelectList.Count - 1
             With CType(SelectList(i), sAozoraData)
                 InputFile = g.YenMark(g.GetAppPath) & "tmp.zip"
-                sFile = .RubyZip
+                sZipUrl = .RubyZip
                 ' A link that does not start with "http" is relative and resolved against the card
                 ' page URL stored at queue time.
-                If (sFile.Length < 5) OrElse (sFile.Substring(0, 4) <> "http") Then
-                    sFile = CAozoraCard.GetNoneLinkUrl(.CurUrl) & sFile
+                If (sZipUrl.Length < 5) OrElse (sZipUrl.Substring(0, 4) <> "http") Then
+                    sZipUrl = CAozoraCard.GetNoneLinkUrl(.CurUrl) & sZipUrl
                 End If
-                If AozoraCard.GetRubyZip(sFile, InputFile, False) Then
+                If AozoraCard.GetRubyZip(sZipUrl, InputFile, False) Then
                     If objmMain.SetInputFile(InputFile, objmMain.txtText, False, False) Then
                         objmMain.ViewTitleAndAuthor(True)
                         Title = objmMain.txtTitle.Text
@@ -368,7 +368,7 @@ NetxFile:
                         Else
                             File = File & ".epub"
                         End If
-                        objmMain.SaveEPubAndMobi(g.YenMark(Dir) & File, Title, Author, objmMain.ProgressBar1, Nothing, CBool(g.Ini.bMobi))
+                        objmMain.SaveEPubAndMobi(g.YenMark(Dir) & File, Title, Author, objmMain.ProgressBar1, Nothing, g.Ini.bMobi)
                     End If
                     ' tmp.zip is removed after every download so the next one starts from a fresh
                     ' file.

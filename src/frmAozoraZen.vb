@@ -214,21 +214,21 @@ Public Class frmAozoraZen
                         '作成ePubファイル名
                         Dim i As Integer = 1
                         Dim outEPubFileName As String
-                        Dim outEPubFilePath As String
+                        Dim outEPubDir As String
                         ' The author subfolder is named from the parsed author before any romaji
                         ' change.
-                        outEPubFilePath = g.YenMark(g.Ini.OutputZenPath) & Author
-                        If System.IO.Directory.Exists(outEPubFilePath) = False Then
-                            System.IO.Directory.CreateDirectory(outEPubFilePath)
+                        outEPubDir = g.YenMark(g.Ini.OutputZenPath) & Author
+                        If System.IO.Directory.Exists(outEPubDir) = False Then
+                            System.IO.Directory.CreateDirectory(outEPubDir)
                         End If
                         ' Tries "[A] T.ePub", then "(2)" up to "(9)"; if "[A] T.ePub" and "[A] T
                         ' (2).ePub" exist, i ends at 3. If all nine exist, i reaches 10 and the
                         ' entry is skipped. With Mobi output the name ends in .mobi instead.
                         Do
                             outEPubFileName = "[" & Author & "] " & Title
-                            If i > 1 Then outEPubFileName &= " (" & CStr(i) & ")"
+                            If i > 1 Then outEPubFileName &= " (" & i & ")"
                             outEPubFileName &= IIf(g.Ini.bMobi, ".mobi", ".ePub")
-                            If System.IO.File.Exists(g.YenMark(outEPubFilePath) & outEPubFileName) = False Then Exit Do
+                            If System.IO.File.Exists(g.YenMark(outEPubDir) & outEPubFileName) = False Then Exit Do
                             i += 1
                         Loop While (i <= 9)
                         If i >= 10 Then
@@ -252,7 +252,7 @@ Public Class frmAozoraZen
 
 
                         'ePubに変換＆ＭＯＢＩに変換
-                        mOwner.SaveEPubAndMobi(g.YenMark(outEPubFilePath) & outEPubFileName, Title, Author, ProgressBar1, log, g.Ini.bMobi)
+                        mOwner.SaveEPubAndMobi(g.YenMark(outEPubDir) & outEPubFileName, Title, Author, ProgressBar1, log, g.Ini.bMobi)
 
                         '状況反映
                         txtLog.Clear()
@@ -271,7 +271,8 @@ Public Class frmAozoraZen
                 Next
             End If
 
-            ' Runs after every file in the folder, ZIP or not, and is followed by a cancel check.
+            ' Runs after every file in the folder, ZIP or not, except a ZIP that the _ruby test
+            ' skips, and is followed by a cancel check.
             GC.Collect()
             Application.DoEvents()
             If bCancel = True Then Exit Sub

@@ -123,16 +123,16 @@ Public Class frmRss
                 If lin = "" Then Continue While
                 Item = New sRssFeed
                 If lin.Contains(",") Then
-                    Dim odr() As String = g.SplitEX(lin, ","c)
-                    Item.Title = odr(0)
-                    Item.url = odr(1)
+                    Dim vals() As String = g.SplitEX(lin, ","c)
+                    Item.Title = vals(0)
+                    Item.url = vals(1)
                     ' The string is converted to Boolean implicitly, so "True" or "False" works
                     ' and any other text throws.
-                    Item.bRssFigure = odr(2)
-                    Item.bRssPageBreak = odr(3)
-                    Item.bRssLink = odr(4)
-                    Item.HtmlActiveStart = odr(5)
-                    Item.HtmlActiveEnd = odr(6)
+                    Item.bRssFigure = vals(2)
+                    Item.bRssPageBreak = vals(3)
+                    Item.bRssLink = vals(4)
+                    Item.HtmlActiveStart = vals(5)
+                    Item.HtmlActiveEnd = vals(6)
                 Else    '旧タイプ（Titleとurlを二つでセット）
                     Item.Title = lin
                     Item.url = lin
@@ -161,8 +161,8 @@ Public Class frmRss
     Private Function SaveRssList(ByRef rList As ListBox, ByVal file As String) As Boolean
         Try
             Dim sw As StreamWriter = New StreamWriter(file, False)
-            For Each _obj As Object In RssFeedList
-                Dim pObj As sRssFeed = _obj
+            For Each obj As Object In RssFeedList
+                Dim pObj As sRssFeed = obj
                 Dim lin As String = "" _
                     & """" & pObj.Title & """" _
                     & ",""" & pObj.url & """" _
@@ -373,8 +373,8 @@ Public Class frmRss
     ''' </summary>
     Public Sub ExecRss()
         Me.txtLog.Clear()
-        For Each _obj As Object In RssFeedList
-            Dim pObj As sRssFeed = _obj
+        For Each obj As Object In RssFeedList
+            Dim pObj As sRssFeed = obj
             System.GC.Collect()
             Application.DoEvents() ' イベント処理
             If bCancel Then Exit Sub
@@ -399,8 +399,7 @@ Public Class frmRss
         txtLog.AppendText(vbCrLf)
         Me.txtLog.AppendText("*入力ファイル=" & item.url)
 
-        Dim sRtn As Boolean = mOwner.SetInputFile(item.url, txtLog, False, True)
-        If sRtn = False Then Return False
+        If mOwner.SetInputFile(item.url, txtLog, False, True) = False Then Return False
         If bSave Then
             mOwner.Aozora.Title = item.Title
             If mOwner.Aozora.FileMode = frmMain.eFileMode.XML Then
