@@ -4,8 +4,7 @@ Public Class StartTests
         Dim f As frmMain = NewMain()
         Dim lines As New List(Of String) From {"吾輩は猫である", "夏目漱石", ""}
         lines.AddRange(body)
-        Dim file As String = WriteSJis(Path.Combine(NewDir(), "neko.txt"), lines.ToArray)
-        Assert.True(f.SetInputFile(file, f.txtText))
+        Assert.True(f.SetInputFile(WriteSJis(Path.Combine(NewDir(), "neko.txt"), lines.ToArray), f.txtText))
         Return f
     End Function
 

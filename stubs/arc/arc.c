@@ -328,7 +328,7 @@ static int add_files(struct archive *a, const char *rel, const char *pat, int re
 }
 
 /* ZIP32J: "-u -q -D -<level> -r "target" "pattern"" run in the folder to be zipped.
-   The target is written afresh: every caller deletes it before the call. Files go in name
+   The target is written afresh, replacing any file of that name. Files go in name
    order, mimetype included, compressed at the given level like every other file. */
 static int zip(const char *cmd)
 {
