@@ -1470,7 +1470,7 @@ Public Class CAozora
     Public HtmlActiveStart As String = ""
     Public HtmlActiveEnd As String = ""
     ''' <summary>
-    ''' Working copies that ReadHtml and AppendHemlLine actually read. ReadXml rebuilds them per
+    ''' Working copies that ReadHtml and AppendHtmlLine actually read. ReadXml rebuilds them per
     ''' item from the public fields.
     ''' </summary>
     Private strHtmlActiveStart As String = ""
@@ -1964,7 +1964,7 @@ Public Class CAozora
         Dim bActiveEnd As Boolean = False
         Dim bScriptOpen As Boolean = False
         Dim bMemo As Boolean = False
-        ' From here on, i holds the current heading size that is passed to AppendHemlLine.
+        ' From here on, i holds the current heading size that is passed to AppendHtmlLine.
         i = 0
         If rProgressBar IsNot Nothing Then
             rProgressBar.Value = 0
@@ -2006,7 +2006,7 @@ Public Class CAozora
                                         s = ""
                                     ElseIf LCase(memo).Contains("<script") Then
                                         bScriptOpen = True
-                                        curItem = Me.AppendHemlLine(bActiveStart, bActiveEnd, lstLines, curItem, s, i, False)
+                                        curItem = Me.AppendHtmlLine(bActiveStart, bActiveEnd, lstLines, curItem, s, i, False)
                                         If bActiveEnd Then GoTo exit_do
                                     ElseIf LCase(memo).Contains("</script") Then
                                         s = ""
@@ -2019,18 +2019,18 @@ Public Class CAozora
                                         Me.HtmlTitle = s
                                         s = ""
                                     ElseIf memo.Length > 3 AndAlso LCase(memo).Substring(0, 2) = "<h" AndAlso IsNumeric(memo.Substring(2, 1)) Then
-                                        curItem = Me.AppendHemlLine(bActiveStart, bActiveEnd, lstLines, curItem, s, i, False)
+                                        curItem = Me.AppendHtmlLine(bActiveStart, bActiveEnd, lstLines, curItem, s, i, False)
                                         If bActiveEnd Then GoTo exit_do
                                         i = CInt(memo.Substring(2, 1))
                                         If i < 4 Then i = 1 Else i = -1
                                     ElseIf memo.Length > 4 AndAlso LCase(memo).Substring(0, 3) = "</h" AndAlso IsNumeric(memo.Substring(3, 1)) Then
-                                        curItem = Me.AppendHemlLine(bActiveStart, bActiveEnd, lstLines, curItem, s, i, False)
+                                        curItem = Me.AppendHtmlLine(bActiveStart, bActiveEnd, lstLines, curItem, s, i, False)
                                         If bActiveEnd Then GoTo exit_do
                                         i = 0
                                     ElseIf LCase(memo).Contains("<img ") Then
                                         If bScriptOpen Then Continue For
                                         If Not Me.bRssFigure Then Continue For
-                                        curItem = Me.AppendHemlLine(bActiveStart, bActiveEnd, lstLines, curItem, s, i, True)
+                                        curItem = Me.AppendHtmlLine(bActiveStart, bActiveEnd, lstLines, curItem, s, i, True)
                                         If bActiveEnd Then GoTo exit_do
                                         Dim img As String = CAozoraCard.GetInnerText(memo, "src=")
                                         Console.WriteLine("　挿絵:" & img)
@@ -2097,7 +2097,7 @@ Public Class CAozora
                                         End If
                                     ElseIf LCase(memo).Contains("<p") Or LCase(memo).Contains("<br") Or LCase(memo).Contains("</li") Then
                                         If bScriptOpen Then Continue For
-                                        curItem = Me.AppendHemlLine(bActiveStart, bActiveEnd, lstLines, curItem, s, i, True)
+                                        curItem = Me.AppendHtmlLine(bActiveStart, bActiveEnd, lstLines, curItem, s, i, True)
                                         If bActiveEnd Then GoTo exit_do
                                     End If
                                 Case Else
@@ -2121,7 +2121,7 @@ Public Class CAozora
 ' only if capture had not ended and no script was open.
 exit_do:
         If Not bActiveEnd And Not bScriptOpen Then
-            curItem = Me.AppendHemlLine(bActiveStart, bActiveEnd, lstLines, curItem, s, i, False)
+            curItem = Me.AppendHtmlLine(bActiveStart, bActiveEnd, lstLines, curItem, s, i, False)
         End If
         sr.Dispose()
         If rProgressBar IsNot Nothing Then
@@ -2136,7 +2136,7 @@ exit_do:
     ''' capture on and is itself dropped. A block containing an end marker switches it off for good
     ''' and is also dropped.
     ''' </summary>
-    Private Function AppendHemlLine(ByRef bActive As Boolean, ByRef bEnded As Boolean, ByRef ALineList As ArrayList, ByRef cur As cALine, ByRef txt As String, ByVal size As Integer, ByVal bCrlf As Boolean) As cALine
+    Private Function AppendHtmlLine(ByRef bActive As Boolean, ByRef bEnded As Boolean, ByRef ALineList As ArrayList, ByRef cur As cALine, ByRef txt As String, ByVal size As Integer, ByVal bCrlf As Boolean) As cALine
         ' Markers are matched by substring. For example, a start marker "本文 開始" splits into two
         ' words, and any text block containing either one activates capture.
         If txt <> "" Then
