@@ -2765,13 +2765,7 @@ exit_do:
             Catch ex As Exception
                 Return Nothing
             End Try
-            Try
-                Using img As Image = System.Drawing.Image.FromStream(fns)
-                    fileImage = New Bitmap(img)
-                End Using
-            Catch ex As Exception
-                fileImage = Nothing
-            End Try
+            fileImage = CopyImage(fns)
             fns.Close()
             fns.Dispose()
         Else
@@ -2787,17 +2781,25 @@ exit_do:
                 fileImage = Nothing
             Else
                 Dim fs As New System.IO.MemoryStream(buff)
-                Try
-                    Using img As Image = System.Drawing.Image.FromStream(fs)
-                        fileImage = New Bitmap(img)
-                    End Using
-                Catch ex As Exception
-                    fileImage = Nothing
-                End Try
+                fileImage = CopyImage(fs)
                 fs.Close()
                 fs.Dispose()
             End If
         End If
         Return fileImage
+    End Function
+
+    ''' <summary>
+    ''' Decodes the stream into a new Bitmap that no longer needs the stream; Nothing when the data
+    ''' is no image.
+    ''' </summary>
+    Private Shared Function CopyImage(ByVal st As System.IO.Stream) As Bitmap
+        Try
+            Using img As Image = System.Drawing.Image.FromStream(st)
+                Return New Bitmap(img)
+            End Using
+        Catch ex As Exception
+            Return Nothing
+        End Try
     End Function
 End Class
